@@ -1,0 +1,192 @@
+Public Class frmMain
+    Friend IsProcessing As Boolean
+    Friend ShowNoLinks As Boolean
+
+    Friend ExcelApp As Microsoft.Office.Interop.Excel.Application = Nothing
+    Friend AutomationHelper As clsLibraryEFT.AutomationControl
+    Friend MacroSecurity As Microsoft.Office.Core.MsoAutomationSecurity = 0
+    Friend StartTime As DateTime
+    Friend CurrentPath As String
+
+    Private Sub QuitMenuItem_Click(sender As Object, e As EventArgs) Handles QuitMenuItem.Click
+        Close()
+    End Sub
+
+    Private Sub RemoveSelectedButton_Click(sender As Object, e As EventArgs) Handles RemoveSelectedButton.Click
+        RemoveWorkbooks(False)
+    End Sub
+
+    Private Sub LinkReportsMenuItem_Click(sender As Object, e As EventArgs) Handles LinkReportsMenuItem.Click
+        LinkTracerUtil.LaunchAccessRuntime()
+    End Sub
+
+    ''' <summary>
+    ''' Adds as children of Node the rows whose ParentID equals CollapseDepth, then recurses with
+    ''' each row's RecordID. NoLinksOnly applies only to this first level because the recursive call
+    ''' passes False.
+    ''' </summary>
+    Private Sub CollapseTree(ByVal CollapseDepth As Integer, ByRef Node As TreeNode, Optional ByVal DisplayStatus As Boolean = True, Optional ByVal NoLinksOnly As Boolean = False)
+        Dim rgx As New System.Text.RegularExpressions.Regex("^(?<Path>.*)\\(?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$",
+                System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+
+        Dim sFilter As String = "ParentID = " & CollapseDepth.ToString()
+        Dim sSort As String = "ReportName ASC"
+        Dim dr As DataRow
+        Dim drv As DataRow()
+        Dim ReportPath As String
+        Dim ReportFileName As String
+        Dim mat As Text.RegularExpressions.Match
+
+        Dim NewNode As TreeNode
+        Dim newline As String
+        Dim statusline As String
+
+        'Get all workbooks in this to the current tree node
+        drv = TracerState.SummaryTable.Select(sFilter, sSort)
+
+        For Each dr In drv
+            ' Status is prefixed with a space, so the colour tests below trim it first.
+            statusline = " " & dr("Status")
+            ReportFileName = dr("DisplayName")
+            mat = rgx.Match(ReportFileName)
+            ReportPath = mat.Groups("Path").ToString()
+
+            newline = dr("ReportName") & statusline
+
+            If NoLinksOnly Then
+                ' Skipping a row also drops its whole subtree.
+                If dr("Status") = "<NO LINKS>" Then : Continue For
+                ElseIf dr("Status") = "<OK><NO LINKS>" Then : Continue For
+                End If
+            End If
+
+            NewNode = New TreeNode(newline)
+
+            ' Any non-empty status outside the listed info and OK values is shown as an error. An
+            ' empty status falls through to the OK colour.
+            If statusline.Trim().Length > 0 _
+            AndAlso statusline.Trim() <> "<NOT IN LIST>" _
+            AndAlso statusline.Trim() <> "<OK><NOT IN LIST>" _
+            AndAlso statusline.Trim() <> "<OK><NO LINKS>" _
+            AndAlso statusline.Trim() <> "<NO LINKS>" _
+            AndAlso statusline.Trim() <> "<OK>" Then
+                NewNode.ForeColor = TracerState.ErrorColor
+            Else
+                If statusline.Trim() = "<NOT IN LIST>" _
+                OrElse statusline.Trim() = "<OK><NOT IN LIST>" _
+                OrElse statusline.Trim() = "<OK><NO LINKS>" _
+                OrElse statusline.Trim() = "<NO LINKS>" Then
+                    NewNode.ForeColor = TracerState.InfoColor
+                Else : NewNode.ForeColor = TracerState.OkColor
+                End If
+            End If
+
+            Node.Nodes.Add(NewNode)
+            CollapseTree(CInt(dr("RecordID")), NewNode, DisplayStatus, False)
+        Next
+
+    End Sub
+
+    Private Sub Worker2_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Worker2.DoWork
+        Dim BGW As System.ComponentModel.BackgroundWorker = CType(sender, System.ComponentModel.BackgroundWorker)
+
+        Dim dr As DataRow
+        Dim Caption As Object = Nothing
+        Dim LinkDepth As Integer = 0
+        Dim pctComplete As Integer = 0
+        Dim TotalCount As Long = TracerState.ResultTable.Rows.Count
+        Dim Canceled As Boolean = False
+
+        For Each dr In TracerState.ResultTable.Rows
+            ' The visited set is cleared for each listed workbook. A workbook already reached from
+            ' an earlier one is traced again under this one.
+            TracerState.VisitedLinks.Clear()
+            Dim CurrentDocument As String = dr("Workbook").ToString()
+            CurrentPath = CurrentDocument
+            ' The first report of each workbook carries 0 as its user state, and the report after
+            ' tracing carries none.
+            Caption = 0
+
+            ' RetryCount is not reset here, so the percentage counts every workbook traced so far
+            ' against this run's total. "/" divides as Double and the Integer assignment rounds,
+            ' so 1 of 3 gives 33.
+            pctComplete = (TracerState.RetryCount / TotalCount) * 100
+
+            ' The carried-over count can exceed TotalCount, so this keeps the reported percentage
+            ' within 0 to 100.
+            If pctComplete > 100 Then : pctComplete = 100
+            End If
+
+            BGW.ReportProgress(pctComplete, Caption)
+
+            LinkDepth = 0
+
+            LinkTracerUtil.TraceWorkbookLinks(CurrentDocument, LinkDepth, ExcelApp)
+
+            TracerState.RetryCount += 1
+
+            pctComplete = (TracerState.RetryCount / TotalCount) * 100
+
+            If pctComplete > 100 Then : pctComplete = 100
+            End If
+
+            BGW.ReportProgress(pctComplete)
+
+            ' Cancellation is checked only after a workbook has been traced, so a cancel request
+            ' waits for the current one to finish.
+            If BGW.CancellationPending Then
+                Canceled = True
+                Exit For
+            End If
+        Next
+
+        ' A cancelled run never reports 100, so the last value stays at the count reached.
+        If Not Canceled Then
+
+            pctComplete = 100
+
+            BGW.ReportProgress(pctComplete)
+        End If
+    End Sub
+
+    Private Sub RemoveAllButton_Click(sender As Object, e As EventArgs) Handles RemoveAllButton.Click
+        RemoveWorkbooks(True)
+    End Sub
+
+    Private Sub DefaultColumnsButton_Click(sender As Object, e As EventArgs) Handles DefaultColumnsButton.Click
+        SetColumnLayout("VARIABLE")
+    End Sub
+
+    Private Sub HelpMenuItem_Click(sender As Object, e As EventArgs) Handles HelpMenuItem.Click
+        LinkTracerUtil.OpenHelpFile()
+    End Sub
+
+    Private Sub frmMain_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+        If e.KeyCode = Keys.F1 Then
+            LinkTracerUtil.OpenHelpFile()
+        End If
+    End Sub
+
+    Private Sub ColorKeyMenuItem_Click(sender As Object, e As EventArgs) Handles ColorKeyMenuItem.Click
+        frmNodeColorKey.ShowDialog()
+    End Sub
+
+    Sub New()
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+        AddHandler Me.Load, AddressOf frmMain_Load
+        AddHandler Me.FormClosing, AddressOf frmMain_FormClosing
+        AddHandler AddFilesButton.Click, AddressOf AddFilesButton_Click
+        AddHandler CancelButton.Click, AddressOf CancelButton_Click
+        AddHandler AddFolderButton.Click, AddressOf AddFolderButton_Click
+        AddHandler StartButton.Click, AddressOf StartButton_Click
+        AddHandler CollapseTreeMenuItem.Click, AddressOf CollapseTreeMenuItem_Click
+        AddHandler ToggleNoLinksMenuItem.Click, AddressOf ToggleNoLinksMenuItem_Click
+        AddHandler Worker2.RunWorkerCompleted, AddressOf Worker2_RunWorkerCompleted
+        AddHandler Worker2.ProgressChanged, AddressOf Worker2_ProgressChanged
+        AddHandler AutofitColumnsButton.Click, AddressOf AutofitColumnsButton_Click
+        AddHandler ExpandTreeMenuItem.Click, AddressOf ExpandTreeMenuItem_Click
+    End Sub
+End Class
