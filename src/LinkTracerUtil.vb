@@ -126,9 +126,9 @@ Module LinkTracerUtil
 
         ' Only the last pass accepts the newer extensions; earlier passes take .xls and .xlt only.
         If TracerState.IsLastPass = True Then
-            sFolderFileFilter = "^(?<Path>.*)\\(?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$"
+            sFolderFileFilter = "^(?<Path>.*)[\\/](?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$"
         Else
-            sFolderFileFilter = "^(?<Path>.*)\\(?<FileName>.*\.(?:xls|xlt))$"
+            sFolderFileFilter = "^(?<Path>.*)[\\/](?<FileName>.*\.(?:xls|xlt))$"
         End If
 
         reExcelFileType = New Regex(sFolderFileFilter, RegexOptions.IgnoreCase)
@@ -859,10 +859,10 @@ Module LinkTracerUtil
 
         Try
 
-            ' Path takes everything before the last backslash, because .* is greedy, and FileName
+            ' Path takes everything before the last backslash or slash, because .* is greedy, and FileName
             ' the rest. For example "C:\a\b\c.xls" gives Path "C:\a\b" and FileName "c.xls". A
             ' path with another extension doesn't match, and both groups then give "".
-            rxExcelFileType = New Regex("^(?<Path>.*)\\(?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$", RegexOptions.IgnoreCase)
+            rxExcelFileType = New Regex("^(?<Path>.*)[\\/](?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$", RegexOptions.IgnoreCase)
 
             ' Get the path of the parent workbook, if there is one
             If iParentWorkbookID <> 0 Then

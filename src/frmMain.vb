@@ -26,7 +26,7 @@ Public Class frmMain
     ''' passes False.
     ''' </summary>
     Private Sub CollapseTree(ByVal CollapseDepth As Integer, ByRef Node As TreeNode, Optional ByVal DisplayStatus As Boolean = True, Optional ByVal NoLinksOnly As Boolean = False)
-        Dim rgx As New System.Text.RegularExpressions.Regex("^(?<Path>.*)\\(?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$",
+        Dim rgx As New System.Text.RegularExpressions.Regex("^(?<Path>.*)[\\/](?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$",
                 System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
         Dim sFilter As String = "ParentID = " & CollapseDepth.ToString()
@@ -169,6 +169,204 @@ Public Class frmMain
 
     Private Sub ColorKeyMenuItem_Click(sender As Object, e As EventArgs) Handles ColorKeyMenuItem.Click
         frmNodeColorKey.ShowDialog()
+    End Sub
+
+    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As EventArgs)
+        ResultsGrid.DataSource = TracerState.ResultTable
+        SetColumnLayout("VARIABLE")
+        ShowWorkbookCount()
+        LicenseInfoBox.Text = TracerState.LicenseChecker.GetUsername & Environment.NewLine _
+            & "Serial Number: " & TracerState.LicenseChecker.GetSerialNumber
+        TrialPictureBox.Visible = TracerState.LicenseChecker.IsTrial
+        TrialAlertLabel.Visible = TracerState.LicenseChecker.IsTrial
+        CancelButton.Enabled = False
+        ' The tree starts with every traced workbook shown; Toggle No Links hides those without links.
+        ShowNoLinks = True
+    End Sub
+
+    ''' <summary>
+    ''' While a run goes it is cancelled and Excel quit before the window closes.
+    ''' </summary>
+    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
+        If IsProcessing Then
+            Worker2.CancelAsync()
+            ExcelApp.Quit()
+        End If
+    End Sub
+
+    Private Sub AddFilesButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        ' The same workbook types that AddWorkbooksFromPath takes on this pass.
+        If TracerState.IsLastPass Then
+            FileDialog.Filter = "Excel Workbooks|*.xls;*.xlt;*.xlsx;*.xlsm;*.xltx;*.xltm"
+        Else
+            FileDialog.Filter = "Excel Workbooks|*.xls;*.xlt"
+        End If
+        If FileDialog.ShowDialog() = DialogResult.OK Then
+            LinkTracerUtil.AddWorkbooksFromPath(FileDialog.FileName)
+            ShowWorkbookCount()
+        End If
+    End Sub
+
+    Private Sub AddFolderButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If FolderDialog.ShowDialog() = DialogResult.OK Then
+            LinkTracerUtil.AddWorkbooksFromPath(FolderDialog.SelectedPath)
+            ShowWorkbookCount()
+        End If
+    End Sub
+
+    Private Sub ShowWorkbookCount()
+        WorkbookCountBox.Text = TracerState.ResultTable.Rows.Count.ToString()
+    End Sub
+
+    ''' <summary>
+    ''' Removes the selected rows, or all rows, from ResultTable and PendingLinks, so that they can
+    ''' be added again.
+    ''' </summary>
+    Friend Sub RemoveWorkbooks(ByVal RemoveAll As Boolean)
+        Dim rows As New List(Of DataRow)
+
+        If RemoveAll Then
+            rows.AddRange(TracerState.ResultTable.Select())
+        Else
+            For Each gridRow As DataGridViewRow In ResultsGrid.SelectedRows
+                rows.Add(CType(gridRow.DataBoundItem, DataRowView).Row)
+            Next
+        End If
+
+        For Each dr As DataRow In rows
+            TracerState.PendingLinks.Remove(CStr(dr("Workbook")))
+            TracerState.ResultTable.Rows.Remove(dr)
+        Next
+        ShowWorkbookCount()
+    End Sub
+
+    ''' <summary>
+    ''' "VARIABLE" lets the columns fill the grid; any other layout fits them to their contents.
+    ''' </summary>
+    Friend Sub SetColumnLayout(ByVal Layout As String)
+        If Layout = "VARIABLE" Then
+            ResultsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
+        Else
+            ResultsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
+            ResultsGrid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
+        End If
+    End Sub
+
+    Private Sub AutofitColumnsButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        SetColumnLayout("AUTOFIT")
+    End Sub
+
+    ''' <summary>
+    ''' Starts a run: Excel is made with macros forced off, and the processes it started are
+    ''' recorded so that a hung one can be ended later.
+    ''' </summary>
+    Private Sub StartButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim knownIds As New List(Of Integer)
+
+        For Each running As Process In Process.GetProcessesByName(TracerState.ExcelProvider)
+            knownIds.Add(running.Id)
+        Next
+
+        LinkTracerUtil.CreateTreeViewLinksTable()
+        ExcelApp = CreateObject("Excel.Application")
+
+        AutomationHelper = New clsLibraryEFT.AutomationControl
+        AutomationHelper.ControlDBPathAndFile = TracerState.LinkTarget
+        AutomationHelper.ControlDBTable = TracerState.ProcessIdTableName
+        AutomationHelper.ProcessName = TracerState.ExcelProvider
+        For Each running As Process In Process.GetProcessesByName(TracerState.ExcelProvider)
+            If Not knownIds.Contains(running.Id) Then AutomationHelper.SaveProcessID(running.Id)
+        Next
+
+        MacroSecurity = ExcelApp.AutomationSecurity
+        ExcelApp.AutomationSecurity = Microsoft.Office.Core.MsoAutomationSecurity.msoAutomationSecurityForceDisable
+        ExcelApp.DisplayAlerts = False
+
+        IsProcessing = True
+        StartTime = DateTime.Now
+        EnableRunControls(False)
+        Worker2.RunWorkerAsync()
+    End Sub
+
+    Private Sub CancelButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Worker2.CancelAsync()
+    End Sub
+
+    Private Sub EnableRunControls(ByVal Enabled As Boolean)
+        StartButton.Enabled = Enabled
+        AddFilesButton.Enabled = Enabled
+        AddFolderButton.Enabled = Enabled
+        RemoveSelectedButton.Enabled = Enabled
+        RemoveAllButton.Enabled = Enabled
+        CancelButton.Enabled = Not Enabled
+    End Sub
+
+    Private Sub Worker2_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
+        ProgressIndicator.Value = e.ProgressPercentage
+        CurrentWorkbookBox.Text = CurrentPath
+        WorkbooksProcessedBox.Text = TracerState.RetryCount.ToString()
+    End Sub
+
+    ''' <summary>
+    ''' Ends a run: Excel is restored, quit and released, hung Excel processes are ended, the
+    ''' results are saved to the Link Tracer database and shown as a tree.
+    ''' </summary>
+    Private Sub Worker2_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        Dim util As New clsLibraryEFT.Utilities
+
+        ExcelApp.AutomationSecurity = MacroSecurity
+        ExcelApp.Quit()
+        LinkTracerUtil.ReleaseComObject(ExcelApp)
+        ExcelApp = Nothing
+
+        If My.Settings.cfgKillHungProcesses = "True" Then
+            AutomationHelper.KillSavedProcessIDs()
+            If Not AutomationHelper.Success Then
+                util.SystemMessage(AutomationHelper.LastErrorText, clsLibraryEFT.Utilities.MsgTitle.Error, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, False, "")
+            End If
+        End If
+
+        If e.Error IsNot Nothing Then
+            util.SystemMessage(e.Error.Message, clsLibraryEFT.Utilities.MsgTitle.Error, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, False, "")
+        End If
+
+        Try
+            LinkTracerUtil.ClearControlTables()
+            LinkTracerUtil.InsertTreeViewLinks()
+            LinkTracerUtil.SaveLinkSummary()
+            TracerState.IsRetryNeeded = True
+        Catch ex As Exception
+            util.SystemMessage(ex.Message, clsLibraryEFT.Utilities.MsgTitle.Error, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, False, "")
+        End Try
+
+        ShowLinkTree()
+        MainTabs.SelectedTab = TreeTab
+        StatusLabel.Text = "Run completed in " & DateTime.Now.Subtract(StartTime).ToString("hh\:mm\:ss") & "."
+        IsProcessing = False
+        EnableRunControls(True)
+    End Sub
+
+    Private Sub ShowLinkTree()
+        Dim root As New TreeNode("Workbooks")
+
+        ReportTree.Nodes.Clear()
+        If TracerState.SummaryTable Is Nothing Then Exit Sub
+        CollapseTree(0, root, True, Not ShowNoLinks)
+        ReportTree.Nodes.Add(root)
+        root.Expand()
+    End Sub
+
+    Private Sub ToggleNoLinksMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+        ShowNoLinks = Not ShowNoLinks
+        ShowLinkTree()
+    End Sub
+
+    Private Sub CollapseTreeMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+        ReportTree.CollapseAll()
+    End Sub
+
+    Private Sub ExpandTreeMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+        ReportTree.ExpandAll()
     End Sub
 
     Sub New()
