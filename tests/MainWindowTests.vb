@@ -31,6 +31,7 @@ Public Class MainWindowTests
                 Assert.Null(form.ExcelApp)
                 Assert.Equal(MsoAutomationSecurity.msoAutomationSecurityLow, excel.AutomationSecurity)
                 Assert.True(form.StartButton.Enabled)
+                Assert.Matches("^Run completed in \d\d:\d\d:\d\d\.$", form.StatusLabel.Text)
             End Sub)
     End Sub
 
