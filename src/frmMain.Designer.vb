@@ -193,6 +193,7 @@ Partial Class frmMain
         '
         'FilesTab
         '
+        Me.FilesTab.Size = New System.Drawing.Size(768, 462)
         Me.FilesTab.Controls.Add(Me.ResultsGrid)
         Me.FilesTab.Controls.Add(Me.AddFilesButton)
         Me.FilesTab.Controls.Add(Me.AddFolderButton)
@@ -213,7 +214,7 @@ Partial Class frmMain
         Me.ResultsGrid.Name = "ResultsGrid"
         Me.ResultsGrid.ReadOnly = True
         Me.ResultsGrid.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.FullRowSelect
-        Me.ResultsGrid.Size = New System.Drawing.Size(756, 404)
+        Me.ResultsGrid.Size = New System.Drawing.Size(756, 394)
         '
         'AddFilesButton
         '
@@ -281,6 +282,7 @@ Partial Class frmMain
         '
         'ReportsTab
         '
+        Me.ReportsTab.Size = New System.Drawing.Size(768, 462)
         Me.ReportsTab.Controls.Add(Me.StartButton)
         Me.ReportsTab.Controls.Add(Me.CancelButton)
         Me.ReportsTab.Controls.Add(Me.ProgressIndicator)
@@ -348,6 +350,7 @@ Partial Class frmMain
         '
         'TreeTab
         '
+        Me.TreeTab.Size = New System.Drawing.Size(768, 462)
         Me.TreeTab.Controls.Add(Me.ReportTree)
         Me.TreeTab.Controls.Add(Me.TreeMenu)
         Me.TreeTab.Name = "TreeTab"
