@@ -312,8 +312,6 @@ Public Class frmMain
     ''' results are saved to the Link Tracer database and shown as a tree.
     ''' </summary>
     Private Sub Worker2_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
-        Dim util As New clsLibraryEFT.Utilities
-
         ExcelApp.AutomationSecurity = MacroSecurity
         ExcelApp.Quit()
         LinkTracerUtil.ReleaseComObject(ExcelApp)
@@ -322,12 +320,12 @@ Public Class frmMain
         If My.Settings.cfgKillHungProcesses = "True" Then
             AutomationHelper.KillSavedProcessIDs()
             If Not AutomationHelper.Success Then
-                util.SystemMessage(AutomationHelper.LastErrorText, clsLibraryEFT.Utilities.MsgTitle.Error, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, False, "")
+                ShowRunError(AutomationHelper.LastErrorText)
             End If
         End If
 
         If e.Error IsNot Nothing Then
-            util.SystemMessage(e.Error.Message, clsLibraryEFT.Utilities.MsgTitle.Error, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, False, "")
+            ShowRunError(e.Error.Message)
         End If
 
         Try
@@ -336,7 +334,7 @@ Public Class frmMain
             LinkTracerUtil.SaveLinkSummary()
             TracerState.IsRetryNeeded = True
         Catch ex As Exception
-            util.SystemMessage(ex.Message, clsLibraryEFT.Utilities.MsgTitle.Error, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, False, "")
+            ShowRunError(ex.Message)
         End Try
 
         ShowLinkTree()
@@ -344,6 +342,11 @@ Public Class frmMain
         StatusLabel.Text = "Run completed in " & DateTime.Now.Subtract(StartTime).ToString("hh\:mm\:ss") & "."
         IsProcessing = False
         EnableRunControls(True)
+    End Sub
+
+    Private Sub ShowRunError(ByVal Message As String)
+        Dim util As New clsLibraryEFT.Utilities
+        util.SystemMessage(Message, clsLibraryEFT.Utilities.MsgTitle.Error, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, False, "")
     End Sub
 
     Private Sub ShowLinkTree()
