@@ -246,6 +246,7 @@ Public Class frmMain
     Friend Sub SetColumnLayout(ByVal Layout As String)
         If Layout = "VARIABLE" Then
             ResultsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
+            ResultsGrid.PerformLayout()
         Else
             ResultsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
             ResultsGrid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)

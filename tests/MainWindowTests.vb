@@ -149,6 +149,7 @@ Public Class MainWindowTests
 
                 form.DefaultColumnsButton.PerformClick()
                 Assert.Equal(DataGridViewAutoSizeColumnsMode.Fill, form.ResultsGrid.AutoSizeColumnsMode)
+                Assert.True(column.Width >= form.ResultsGrid.ClientSize.Width - form.ResultsGrid.RowHeadersWidth - 4, "the column does not fill the grid: " & column.Width)
             End Sub)
     End Sub
 
