@@ -54,6 +54,7 @@ Module LinkTracerUtil
             Else
                 bResults = True
             End If
+            subKey.Close()
         End If
 
         Return bResults
@@ -90,6 +91,7 @@ Module LinkTracerUtil
             Else
                 bResults = True
             End If
+            subKey.Close()
         End If
 
         Return bResults
@@ -927,8 +929,8 @@ Module LinkTracerUtil
                 sDisplayNameClean = EscapeQuotes(sWorkbookPathName)
                 ' Quotes are doubled because the path sits inside a quoted literal of the Select
                 ' filter. The pair (ParentID, DisplayName) is kept unique. When the caller added
-                ' this workbook's row before recursing, the check finds that row and the caller's
-                ' status stays.
+                ' this workbook's row before recursing, the check finds that row, and a workbook
+                ' without links gets <NO LINKS> after the caller's <OK>.
                 sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                     sDisplayNameClean & "'"
                 roFind = TracerState.SummaryTable.Select(sLookForward)
@@ -956,6 +958,10 @@ Module LinkTracerUtil
                     End If
 
                     TracerState.SummaryTable.Rows.Add(rowNew)
+
+                Else
+
+                    roFind(0)("Status") = CStr(roFind(0)("Status")).Replace("<OK>", sLinkRaw)
 
                 End If
 
@@ -1140,10 +1146,11 @@ Module LinkTracerUtil
 
                                 ' The child row was added just above, so RowIndex equals its
                                 ' RecordID. The recursive call gets this workbook's record as
-                                ' parent, finds the child row already present under it, keeps the
-                                ' status set here, and takes RowIndex as the parent for the
-                                ' child's own links. Adding any row between that Rows.Add and this
-                                ' call would hang the grandchildren off the wrong record.
+                                ' parent, finds the child row already present under it, adds
+                                ' <NO LINKS> to the status set here when the child has no links,
+                                ' and takes RowIndex as the parent for the child's own links.
+                                ' Adding any row between that Rows.Add and this call would hang
+                                ' the grandchildren off the wrong record.
                                 ' Recursion follows only links that opened cleanly and that don't
                                 ' name the workbook being traced (compared without case).
                                 If UCase(sWorkbookPathName) <> UCase(sChildPath) Then

@@ -68,6 +68,7 @@ Public Class frmMain
             AndAlso statusline.Trim() <> "<NOT IN LIST>" _
             AndAlso statusline.Trim() <> "<OK><NOT IN LIST>" _
             AndAlso statusline.Trim() <> "<OK><NO LINKS>" _
+            AndAlso statusline.Trim() <> "<OK><NO LINKS><NOT IN LIST>" _
             AndAlso statusline.Trim() <> "<NO LINKS>" _
             AndAlso statusline.Trim() <> "<OK>" Then
                 NewNode.ForeColor = TracerState.ErrorColor
@@ -75,6 +76,7 @@ Public Class frmMain
                 If statusline.Trim() = "<NOT IN LIST>" _
                 OrElse statusline.Trim() = "<OK><NOT IN LIST>" _
                 OrElse statusline.Trim() = "<OK><NO LINKS>" _
+                OrElse statusline.Trim() = "<OK><NO LINKS><NOT IN LIST>" _
                 OrElse statusline.Trim() = "<NO LINKS>" Then
                     NewNode.ForeColor = TracerState.InfoColor
                 Else : NewNode.ForeColor = TracerState.OkColor

@@ -32,7 +32,7 @@ Public Class LinkTracerUtilTests
         Assert.Equal("top.xlsx <CIRCULAR LINK>", String.Join(" ", TracerState.SummaryTable.Select("ParentID = 2")(0).ItemArray.Skip(3)))
         Assert.Equal("<NO ACCESS PWD>", StatusOf(Path.Combine(folder, "locked.xlsx")))
         Assert.Equal("<MISSING FROM PATH>", StatusOf(gone))
-        Assert.Equal("<OK><NOT IN LIST>", StatusOf(Path.Combine(other, "outside.xlsx")))
+        Assert.Equal("<OK><NO LINKS><NOT IN LIST>", StatusOf(Path.Combine(other, "outside.xlsx")))
         Assert.Equal("<NO ACCESS><NOT IN LIST>", TracerState.SummaryTable.Select("ParentID = 1 AND DisplayName LIKE '*broken.xlsx'")(0)("Status"))
         Assert.Equal("<NO ACCESS PWD>", StatusOf(lockedTop))
         Assert.Equal("<NO ACCESS>", TracerState.SummaryTable.Select("ParentID = 0 AND DisplayName LIKE '*broken.xlsx'")(0)("Status"))

@@ -22,8 +22,8 @@ Public Class MainWindowTests
                 WaitFor(Function() Not form.IsProcessing)
 
                 Assert.Equal("<OK>", StatusOf(first))
-                Assert.Equal("<OK>", StatusOf(Path.Combine(folder, "second.xlsx")))
-                Assert.Equal("<OK><NOT IN LIST>", StatusOf(Path.Combine(folder, "outside.xlsx")))
+                Assert.Equal("<OK><NO LINKS>", StatusOf(Path.Combine(folder, "second.xlsx")))
+                Assert.Equal("<OK><NO LINKS><NOT IN LIST>", StatusOf(Path.Combine(folder, "outside.xlsx")))
                 Assert.Equal(100, form.ProgressIndicator.Value)
                 Assert.Equal(processedBefore + 2, TracerState.RetryCount)
                 Assert.Equal(TracerState.RetryCount.ToString(), form.WorkbooksProcessedBox.Text)
@@ -159,8 +159,9 @@ Public Class MainWindowTests
             Sub()
                 SetUpBehindLicence()
                 Dim folder As String = NewFolder()
-                Dim parent As String = MakeWorkbook(folder, "parent.xlsx", "child.xlsx", "gone.xlsx")
+                Dim parent As String = MakeWorkbook(folder, "parent.xlsx", "child.xlsx", "gone.xlsx", "leaf.xlsx")
                 Dim child As String = MakeWorkbook(folder, "child.xlsx")
+                MakeWorkbook(folder, "leaf.xlsx")
                 Dim form As frmMain = OpenMainWindow(parent, child)
 
                 RunTrace(form)
@@ -172,8 +173,9 @@ Public Class MainWindowTests
                 Assert.Equal(TracerState.InfoColor, top(0).ForeColor)
                 Assert.Equal(parent & " <OK>", top(1).Text)
                 Assert.Equal(TracerState.OkColor, top(1).ForeColor)
-                Assert.Equal({"child.xlsx <OK>", "gone.xlsx <MISSING FROM PATH><NOT IN LIST>"}, top(1).Nodes.Cast(Of TreeNode).Select(Function(node) node.Text))
+                Assert.Equal({"child.xlsx <OK><NO LINKS>", "gone.xlsx <MISSING FROM PATH><NOT IN LIST>", "leaf.xlsx <OK><NO LINKS><NOT IN LIST>"}, top(1).Nodes.Cast(Of TreeNode).Select(Function(node) node.Text))
                 Assert.Equal(TracerState.ErrorColor, top(1).Nodes(1).ForeColor)
+                Assert.Equal(TracerState.InfoColor, top(1).Nodes(2).ForeColor)
 
                 form.CollapseTreeMenuItem.PerformClick()
                 Assert.False(form.ReportTree.Nodes(0).IsExpanded)
