@@ -102,9 +102,10 @@ Module LinkTracerUtil
 #Region " Add selected Workbook into Treeview or List "
 
     ''' <summary>
-    ''' Fills LinkLog with the workbooks for this selection and adds new ones to ResultTable.
-    ''' LinkLog is cleared on each call, whereas PendingLinks keeps growing across calls. A path
-    ''' matching the workbook pattern is treated as one file; anything else is treated as a folder.
+    ''' Fills SelectedWorkbooks with the workbooks for this selection and adds new ones to
+    ''' WorkbookTable. SelectedWorkbooks is cleared on each call, whereas ListedWorkbooks keeps
+    ''' growing across calls. A path matching the workbook pattern is treated as one file; anything
+    ''' else is treated as a folder.
     ''' </summary>
     Public Sub AddWorkbooksFromPath(ByVal sWorkbookFullName As String, _
                                     Optional ByVal bYesToAll As Boolean = False, _
@@ -126,8 +127,8 @@ Module LinkTracerUtil
         Dim sFolderFileFilter As String
         Dim sMessage As String
 
-        ' Only the last pass accepts the newer extensions; earlier passes take .xls and .xlt only.
-        If TracerState.IsLastPass = True Then
+        ' Only with Excel 12 are the newer extensions accepted; otherwise .xls and .xlt only.
+        If TracerState.IsExcel12Found = True Then
             sFolderFileFilter = "^(?<Path>.*)[\\/](?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$"
         Else
             sFolderFileFilter = "^(?<Path>.*)[\\/](?<FileName>.*\.(?:xls|xlt))$"
@@ -145,10 +146,10 @@ Module LinkTracerUtil
             ' The file name serves as the search pattern, so the result is the file itself, or
             ' nothing when it isn't on disk.
             asFileFolderList = Directory.GetFiles(sFilePath, sFileName, SearchOption.TopDirectoryOnly)
-            TracerState.LinkLog.Clear()
+            TracerState.SelectedWorkbooks.Clear()
 
             For Each sWorkbook As String In asFileFolderList
-                TracerState.LinkLog.Add(sWorkbook)
+                TracerState.SelectedWorkbooks.Add(sWorkbook)
             Next
 
         Else
@@ -179,26 +180,26 @@ Module LinkTracerUtil
             If bAddLowerFolders = True Then
 
                 ' "*.xl*" is wider than the allowed set; the regex below narrows it to the
-                ' extensions for this pass.
+                ' extensions accepted above.
                 asFileFolderList = Directory.GetFiles(sWorkbookFullName, "*.xl*", SearchOption.AllDirectories)
-                TracerState.LinkLog.Clear()
+                TracerState.SelectedWorkbooks.Clear()
 
                 For Each sWorkbook As String In asFileFolderList
                     'Go thru list of files - only keep those with Excel extentioned files!
                     If reExcelFileType.Match(sWorkbook).Success = True Then
-                        TracerState.LinkLog.Add(sWorkbook)
+                        TracerState.SelectedWorkbooks.Add(sWorkbook)
                     End If
                 Next
 
             Else
 
                 asFileFolderList = Directory.GetFiles(sWorkbookFullName, "*.xl*", SearchOption.TopDirectoryOnly)
-                TracerState.LinkLog.Clear()
+                TracerState.SelectedWorkbooks.Clear()
 
                 For Each sWorkbook As String In asFileFolderList
                     'Go thru list of files - only keep those with Excel extentioned files!
                     If reExcelFileType.Match(sWorkbook).Success = True Then
-                        TracerState.LinkLog.Add(sWorkbook)
+                        TracerState.SelectedWorkbooks.Add(sWorkbook)
                     End If
                 Next
 
@@ -209,16 +210,16 @@ Module LinkTracerUtil
         iNewCount = 0
         iExistCount = 0
 
-        ' The PendingLinks check keeps duplicates out of ResultTable, where a repeated path would
+        ' The ListedWorkbooks check keeps duplicates out of WorkbookTable, where a repeated path would
         ' break the primary key.
-        For Each oWorkbook As Object In TracerState.LinkLog
+        For Each oWorkbook As Object In TracerState.SelectedWorkbooks
             ' If the filename is not in the datatable add it
             ' If it is already there go to the next file name
-            If TracerState.PendingLinks.Contains(CStr(oWorkbook)) = True Then
+            If TracerState.ListedWorkbooks.Contains(CStr(oWorkbook)) = True Then
                 iExistCount += 1
             Else
-                TracerState.ResultTable.Rows.Add(New Object() {oWorkbook})
-                TracerState.PendingLinks.Add(CStr(oWorkbook))
+                TracerState.WorkbookTable.Rows.Add(New Object() {oWorkbook})
+                TracerState.ListedWorkbooks.Add(CStr(oWorkbook))
                 iNewCount = iNewCount + 1
             End If
         Next
@@ -266,7 +267,7 @@ Module LinkTracerUtil
 #Region " Write findings to Link Tracer Collection to Survey App's Access database "
 
     ''' <summary>
-    ''' Copies every SummaryTable row into tblTreeViewLinks. Any error is rethrown, and the
+    ''' Copies every TreeViewLinksTable row into tblTreeViewLinks. Any error is rethrown, and the
     ''' connection is always closed. ClearControlTables should run first, since RecordID numbering
     ''' restarts at 1 every run.
     ''' </summary>
@@ -286,7 +287,7 @@ Module LinkTracerUtil
 
             'Setup connection to the control database
             strConnString = "Provider=Microsoft.Jet.OLEDB.4.0;" & _
-                            "Data Source=" & TracerState.LinkPath & ";"
+                            "Data Source=" & TracerState.DatabasePath & ";"
 
             conDT = New OleDb.OleDbConnection(strConnString)
             conDT.Open()
@@ -303,7 +304,7 @@ Module LinkTracerUtil
             strComString = strComString & " VALUES(?,?,?,?,?)"
 
             ' insert all files (open or closed)
-            For Each rowTemp In TracerState.SummaryTable.Rows
+            For Each rowTemp In TracerState.TreeViewLinksTable.Rows
 
                 ' Parameters are positional and cleared for each row; their order must follow the
                 ' column list in the INSERT.
@@ -364,7 +365,7 @@ Module LinkTracerUtil
 
         Try
 
-            sFileAndPath = TracerState.LinkPath
+            sFileAndPath = TracerState.DatabasePath
 
             If Not IO.File.Exists(sFileAndPath) = True Then
                 Throw New Exception("Missing control database: '" & sFileAndPath & "'!")
@@ -441,7 +442,7 @@ Module LinkTracerUtil
 #End Region
 #Region " Create the selected Workbooks DataTable "
     ''' <summary>
-    ''' Replaces ResultTable, dropping any earlier rows.
+    ''' Replaces WorkbookTable, dropping any earlier rows.
     ''' </summary>
     Public Sub CreateWorkbookTable()
 
@@ -451,7 +452,7 @@ Module LinkTracerUtil
         Try
 
             'Create: Workbooks
-            TracerState.ResultTable = New System.Data.DataTable()
+            TracerState.WorkbookTable = New System.Data.DataTable()
 
             'Workbook = Full path + filename.ext
             oColumn = New DataColumn()
@@ -462,10 +463,10 @@ Module LinkTracerUtil
             oColumn.Unique = False
             oColumn.AllowDBNull = False
             oColumn.ReadOnly = False
-            TracerState.ResultTable.Columns.Add(oColumn)
+            TracerState.WorkbookTable.Columns.Add(oColumn)
 
             ' Setup the primary key and index
-            TracerState.ResultTable.PrimaryKey = New DataColumn() {TracerState.ResultTable.Columns(0)}
+            TracerState.WorkbookTable.PrimaryKey = New DataColumn() {TracerState.WorkbookTable.Columns(0)}
 
         Catch exp As Exception
 
@@ -485,8 +486,8 @@ Module LinkTracerUtil
 
         Try
 
-            If TracerState.SummaryTable Is Nothing Then
-                TracerState.SummaryTable = New System.Data.DataTable()
+            If TracerState.TreeViewLinksTable Is Nothing Then
+                TracerState.TreeViewLinksTable = New System.Data.DataTable()
 
                 Dim oColumn As DataColumn = New DataColumn()
                 oColumn.ColumnName = "RecordID"
@@ -494,7 +495,7 @@ Module LinkTracerUtil
                 oColumn.Unique = True
                 oColumn.AllowDBNull = False
                 oColumn.ReadOnly = False
-                TracerState.SummaryTable.Columns.Add(oColumn)
+                TracerState.TreeViewLinksTable.Columns.Add(oColumn)
 
                 oColumn = New DataColumn()
                 oColumn.ColumnName = "ParentID"
@@ -502,7 +503,7 @@ Module LinkTracerUtil
                 oColumn.Unique = False
                 oColumn.AllowDBNull = False
                 oColumn.ReadOnly = False
-                TracerState.SummaryTable.Columns.Add(oColumn)
+                TracerState.TreeViewLinksTable.Columns.Add(oColumn)
 
                 oColumn = New DataColumn()
                 oColumn.ColumnName = "DisplayName"
@@ -510,7 +511,7 @@ Module LinkTracerUtil
                 oColumn.Unique = False
                 oColumn.AllowDBNull = True
                 oColumn.ReadOnly = False
-                TracerState.SummaryTable.Columns.Add(oColumn)
+                TracerState.TreeViewLinksTable.Columns.Add(oColumn)
 
                 oColumn = New DataColumn()
                 oColumn.ColumnName = "ReportName"
@@ -518,7 +519,7 @@ Module LinkTracerUtil
                 oColumn.Unique = False
                 oColumn.AllowDBNull = True
                 oColumn.ReadOnly = False
-                TracerState.SummaryTable.Columns.Add(oColumn)
+                TracerState.TreeViewLinksTable.Columns.Add(oColumn)
 
                 oColumn = New DataColumn()
                 oColumn.ColumnName = "Status"
@@ -526,14 +527,14 @@ Module LinkTracerUtil
                 oColumn.Unique = False
                 oColumn.AllowDBNull = True
                 oColumn.ReadOnly = False
-                TracerState.SummaryTable.Columns.Add(oColumn)
+                TracerState.TreeViewLinksTable.Columns.Add(oColumn)
 
             Else
-                TracerState.SummaryTable.Clear()
+                TracerState.TreeViewLinksTable.Clear()
             End If
 
             ' RecordID numbering restarts at 1 on each run. ParentID 0 is kept for "no parent".
-            TracerState.RowIndex = 0
+            TracerState.LastRecordID = 0
 
         Catch exp As Exception
 
@@ -647,7 +648,7 @@ Module LinkTracerUtil
 #Region " Open the Link Tracer database in the Access Runtime "
 
     ''' <summary>
-    ''' Opens the result database only when IsRetryNeeded is set. The launcher path is read from a
+    ''' Opens the result database only when IsResultSaved is set. The launcher path is read from a
     ''' location file beside the application.
     ''' </summary>
     Public Sub LaunchAccessRuntime()
@@ -669,7 +670,7 @@ Module LinkTracerUtil
         Dim sPattern As String
         Dim sMessage As String
 
-        If TracerState.IsRetryNeeded = True Then
+        If TracerState.IsResultSaved = True Then
 
             sLocationFile = "EFTAccessRuntimeLocation.txt"
             sLocationPath = Startup.AppDirectory & "\" & sLocationFile
@@ -701,7 +702,7 @@ Module LinkTracerUtil
 
             sProgramToRun = sRuntimePath.Trim()
             ' Quoted so a database path with spaces stays a single argument.
-            sArguments = "/runtime """ & TracerState.LinkPath & """"
+            sArguments = "/runtime """ & TracerState.DatabasePath & """"
 
             oProcess = New System.Diagnostics.Process
             oProcess.StartInfo.FileName = sProgramToRun
@@ -819,7 +820,7 @@ Module LinkTracerUtil
 #Region "Trace the links of the chosen files - Main Processing"
 
     ''' <summary>
-    ''' Records one workbook and, depth first, every workbook it links to, as rows of SummaryTable
+    ''' Records one workbook and, depth first, every workbook it links to, as rows of TreeViewLinksTable
     ''' joined by ParentID to RecordID. iParentWorkbookID is 0 for a selected top-level workbook.
     ''' oExcelApp must already be running and is left open for the caller. Statuses are &lt;OK&gt;,
     ''' &lt;OK&gt;&lt;NO LINKS&gt;, &lt;NO ACCESS&gt;, &lt;NO ACCESS PWD&gt;, &lt;CIRCULAR LINK&gt;
@@ -870,10 +871,10 @@ Module LinkTracerUtil
             If iParentWorkbookID <> 0 Then
 
                 ' The parent's folder is used only to shorten ReportName. The parent record must
-                ' already be in SummaryTable, since roFind(0) is read without a check.
+                ' already be in TreeViewLinksTable, since roFind(0) is read without a check.
                 sLookForward = "[RecordID] = " & iParentWorkbookID.ToString
 
-                roFind = TracerState.SummaryTable.Select(sLookForward)
+                roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
                 sAppendParentParentFolder = CStr(roFind(0)("DisplayName"))
 
                 oMatchFirst = rxExcelFileType.Match(sAppendParentParentFolder)
@@ -933,16 +934,16 @@ Module LinkTracerUtil
                 ' without links gets <NO LINKS> after the caller's <OK>.
                 sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                     sDisplayNameClean & "'"
-                roFind = TracerState.SummaryTable.Select(sLookForward)
+                roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
 
                 ' If it is not
                 '   then add
                 '   else skip 
                 If roFind.Length = 0 Then
 
-                    rowNew = TracerState.SummaryTable.NewRow()
-                    TracerState.RowIndex = TracerState.RowIndex + 1
-                    iRecord = TracerState.RowIndex
+                    rowNew = TracerState.TreeViewLinksTable.NewRow()
+                    TracerState.LastRecordID = TracerState.LastRecordID + 1
+                    iRecord = TracerState.LastRecordID
                     rowNew("RecordID") = iRecord
                     rowNew("ParentID") = iParentWorkbookID
                     rowNew("DisplayName") = sWorkbookPathName
@@ -957,7 +958,7 @@ Module LinkTracerUtil
                         rowNew("ReportName") = sWorkbookPathName
                     End If
 
-                    TracerState.SummaryTable.Rows.Add(rowNew)
+                    TracerState.TreeViewLinksTable.Rows.Add(rowNew)
 
                 Else
 
@@ -982,16 +983,16 @@ Module LinkTracerUtil
                 sDisplayNameClean = EscapeQuotes(sWorkbookPathName)
                 sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                     sDisplayNameClean & "'"
-                roFind = TracerState.SummaryTable.Select(sLookForward)
+                roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
 
                 ' If it is not
                 '   then add
                 '   else skip 
                 If roFind.Length = 0 Then
 
-                    rowNew = TracerState.SummaryTable.NewRow()
-                    TracerState.RowIndex = TracerState.RowIndex + 1
-                    iRecord = TracerState.RowIndex
+                    rowNew = TracerState.TreeViewLinksTable.NewRow()
+                    TracerState.LastRecordID = TracerState.LastRecordID + 1
+                    iRecord = TracerState.LastRecordID
                     rowNew("RecordID") = iRecord
                     rowNew("ParentID") = iParentWorkbookID
                     rowNew("DisplayName") = sWorkbookPathName
@@ -1003,7 +1004,7 @@ Module LinkTracerUtil
                         rowNew("ReportName") = sWorkbookPathName
                     End If
 
-                    TracerState.SummaryTable.Rows.Add(rowNew)
+                    TracerState.TreeViewLinksTable.Rows.Add(rowNew)
 
                 End If
                 Exit Function
@@ -1015,9 +1016,9 @@ Module LinkTracerUtil
             If Not oLinkList Is Nothing Then
 
                 ' The links hang off the record just added
-                iParentWorkbookID = TracerState.RowIndex
+                iParentWorkbookID = TracerState.LastRecordID
 
-                ' From here iParentWorkbookID is this workbook's own RecordID, read from RowIndex
+                ' From here iParentWorkbookID is this workbook's own RecordID, read from LastRecordID
                 ' on the basis that the last row added is this workbook's; every link row below
                 ' hangs off it. LinkSources gives a 1-based array, so the sort keeps it 1-based
                 ' and the loop runs 1 to UBound; links are recorded in alphabetical order.
@@ -1030,7 +1031,7 @@ Module LinkTracerUtil
 
                     ' Find the parent record
                     sLookForward = "[RecordID] = " & iParentWorkbookID.ToString
-                    roFind = TracerState.SummaryTable.Select(sLookForward)
+                    roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
                     sAppendParentParentFolder = CStr(roFind(0)("DisplayName"))
 
                     oMatchFirst = rxExcelFileType.Match(sAppendParentParentFolder)
@@ -1050,9 +1051,9 @@ Module LinkTracerUtil
                         ' whether that workbook is an ancestor or not.
                         sLinkRaw = "<CIRCULAR LINK>"
 
-                        rowNew = TracerState.SummaryTable.NewRow()
-                        TracerState.RowIndex = TracerState.RowIndex + 1
-                        iRecord = TracerState.RowIndex
+                        rowNew = TracerState.TreeViewLinksTable.NewRow()
+                        TracerState.LastRecordID = TracerState.LastRecordID + 1
+                        iRecord = TracerState.LastRecordID
                         rowNew("RecordID") = iRecord
                         rowNew("ParentID") = iParentWorkbookID
                         rowNew("DisplayName") = sChildPath
@@ -1064,7 +1065,7 @@ Module LinkTracerUtil
                             rowNew("ReportName") = sChildPath
                         End If
 
-                        TracerState.SummaryTable.Rows.Add(rowNew)
+                        TracerState.TreeViewLinksTable.Rows.Add(rowNew)
 
                     Else
 
@@ -1105,10 +1106,10 @@ Module LinkTracerUtil
                             End If
 
                             ' Is the linked file in our fileset?
-                            If TracerState.LinkLog.Contains(sChildPath) = False Then
+                            If TracerState.SelectedWorkbooks.Contains(sChildPath) = False Then
 
                                 ' <NOT IN LIST> is appended when the link points outside the
-                                ' workbooks chosen for this run (LinkLog), giving for example
+                                ' workbooks chosen for this run (SelectedWorkbooks), giving for example
                                 ' "<OK><NOT IN LIST>".
                                 If sLinkRaw = "" Then
                                     sLinkRaw = "<NOT IN LIST>"
@@ -1121,16 +1122,16 @@ Module LinkTracerUtil
                             sDisplayNameClean = EscapeQuotes(sChildPath)
                             sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                              sDisplayNameClean & "'"
-                            roFind = TracerState.SummaryTable.Select(sLookForward)
+                            roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
 
                             ' If it is not
                             '   then add
                             '   else skip 
                             If roFind.Length = 0 Then
 
-                                rowNew = TracerState.SummaryTable.NewRow()
-                                TracerState.RowIndex = TracerState.RowIndex + 1
-                                iRecord = TracerState.RowIndex
+                                rowNew = TracerState.TreeViewLinksTable.NewRow()
+                                TracerState.LastRecordID = TracerState.LastRecordID + 1
+                                iRecord = TracerState.LastRecordID
                                 rowNew("RecordID") = iRecord
                                 rowNew("ParentID") = iParentWorkbookID
                                 rowNew("DisplayName") = sChildPath
@@ -1142,13 +1143,13 @@ Module LinkTracerUtil
                                     rowNew("ReportName") = sChildPath
                                 End If
 
-                                TracerState.SummaryTable.Rows.Add(rowNew)
+                                TracerState.TreeViewLinksTable.Rows.Add(rowNew)
 
-                                ' The child row was added just above, so RowIndex equals its
+                                ' The child row was added just above, so LastRecordID equals its
                                 ' RecordID. The recursive call gets this workbook's record as
                                 ' parent, finds the child row already present under it, adds
                                 ' <NO LINKS> to the status set here when the child has no links,
-                                ' and takes RowIndex as the parent for the child's own links.
+                                ' and takes LastRecordID as the parent for the child's own links.
                                 ' Adding any row between that Rows.Add and this call would hang
                                 ' the grandchildren off the wrong record.
                                 ' Recursion follows only links that opened cleanly and that don't
@@ -1166,7 +1167,7 @@ Module LinkTracerUtil
                         Else
 
                             ' Marked as missing, or missing and also not in the list
-                            If TracerState.LinkLog.Contains(sChildPath) Then
+                            If TracerState.SelectedWorkbooks.Contains(sChildPath) Then
                                 ' A missing file is recorded but never opened or followed.
                                 sLinkRaw = "<MISSING FROM PATH>"
                             Else
@@ -1176,16 +1177,16 @@ Module LinkTracerUtil
                             sDisplayNameClean = EscapeQuotes(sChildPath)
                             sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                                 sDisplayNameClean & "'"
-                            roFind = TracerState.SummaryTable.Select(sLookForward)
+                            roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
 
                             ' If it is not
                             '   then add
                             '   else skip 
                             If roFind.Length = 0 Then
 
-                                rowNew = TracerState.SummaryTable.NewRow()
-                                TracerState.RowIndex = TracerState.RowIndex + 1
-                                iRecord = TracerState.RowIndex
+                                rowNew = TracerState.TreeViewLinksTable.NewRow()
+                                TracerState.LastRecordID = TracerState.LastRecordID + 1
+                                iRecord = TracerState.LastRecordID
                                 rowNew("RecordID") = iRecord
                                 rowNew("ParentID") = iParentWorkbookID
                                 rowNew("DisplayName") = sChildPath
@@ -1197,7 +1198,7 @@ Module LinkTracerUtil
                                     rowNew("ReportName") = sChildPath
                                 End If
 
-                                TracerState.SummaryTable.Rows.Add(rowNew)
+                                TracerState.TreeViewLinksTable.Rows.Add(rowNew)
 
                             End If
 
@@ -1277,7 +1278,7 @@ Module LinkTracerUtil
 
             'Setup connection to the control database
             strConnString = "Provider=Microsoft.Jet.OLEDB.4.0;" & _
-                            "Data Source=" & TracerState.LinkPath & ";"
+                            "Data Source=" & TracerState.DatabasePath & ";"
 
             conDT = New OleDb.OleDbConnection(strConnString)
             conDT.Open()
@@ -1330,11 +1331,11 @@ Module LinkTracerUtil
                 bAccessNoDocked = False
 
                 ' Quotes are doubled for the Select filter. InList is True only when the path is
-                ' one of the workbooks the user selected (ResultTable).
+                ' one of the workbooks the user selected (WorkbookTable).
                 sWorkbookCleanName = EscapeQuotes(sWorkbookPathName)
 
                 ' Was the workbook one of the selected ones?
-                roFind = TracerState.ResultTable.Select("[Workbook] = '" & sWorkbookCleanName & "'")
+                roFind = TracerState.WorkbookTable.Select("[Workbook] = '" & sWorkbookCleanName & "'")
                 If roFind.Length > 0 Then
                     bWorkbookFound = True
                 End If

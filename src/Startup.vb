@@ -137,9 +137,9 @@ Module Startup
             ' get this systems name
             strCompName = System.Environment.MachineName.ToUpper
 
-            TracerState.IsFirstPass = LinkTracerUtil.IsExcel11Installed()
+            TracerState.IsExcel11Found = LinkTracerUtil.IsExcel11Installed()
 
-            TracerState.IsLastPass = LinkTracerUtil.IsExcel12Installed()
+            TracerState.IsExcel12Found = LinkTracerUtil.IsExcel12Installed()
 
             ' Only used in the message; C:\Tools\WLT gives C:\, a UNC path gives its
             ' \\server\share root.
@@ -260,16 +260,16 @@ Module Startup
 
             ' Both database files must sit beside the executable; a missing one stops startup
             ' before any Excel process is touched.
-            TracerState.LinkPath = System.IO.Path.Combine(AppDirectory, "LinkTracer.mde")
-            If System.IO.File.Exists(TracerState.LinkPath) Then
+            TracerState.DatabasePath = System.IO.Path.Combine(AppDirectory, "LinkTracer.mde")
+            If System.IO.File.Exists(TracerState.DatabasePath) Then
             Else
                 strMsg = "Required Component Missing; please re-install software!" & System.Environment.NewLine & "Component: LinkTracer.mde"
                 util.SystemMessage(strMsg, clsLibraryEFT.Utilities.MsgTitle.Critical, MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, False, "Can't Start Software")
                 Exit Sub
             End If
 
-            TracerState.LinkTarget = System.IO.Path.Combine(AppDirectory, "Workspace.mde")
-            If System.IO.File.Exists(TracerState.LinkTarget) Then
+            TracerState.WorkspacePath = System.IO.Path.Combine(AppDirectory, "Workspace.mde")
+            If System.IO.File.Exists(TracerState.WorkspacePath) Then
             Else
                 strMsg = "Required Component Missing; please re-install software!" & System.Environment.NewLine & "Component: Workspace.mde"
                 util.SystemMessage(strMsg, clsLibraryEFT.Utilities.MsgTitle.Critical, MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, False, "Can't Start Software")
@@ -282,7 +282,7 @@ Module Startup
             au = New clsLibraryEFT.AutomationControl
             ' The process IDs to end are read from tblProcessIDs in Workspace.mde, which is why
             ' that file is checked first.
-            au.ControlDBPathAndFile = TracerState.LinkTarget
+            au.ControlDBPathAndFile = TracerState.WorkspacePath
             au.ControlDBTable = "tblProcessIDs"
             au.ProcessName = "excel"
             ' Runs before the main window opens, so only Excel processes listed from earlier runs

@@ -35,17 +35,12 @@ Module TracerState
     Friend Const WorkspaceDatabaseFile = "Workspace.mde"
 
     '06/01/17
-    Friend Const ExcelProvider = "excel"
+    Friend Const ExcelProcessName = "excel"
     Friend Const ProcessIdTableName = "tblProcessIDs"
     Friend Const ExcelDataSource = "excel"
 
     Friend LicenseChecker As DeployLXLicenseCheck
 
-    ''' <summary>
-    ''' Strings declared without an initializer start as Nothing, not "", unlike CurrentOperation.
-    ''' </summary>
-    Friend LinkPath As String
-    Friend LinkTarget As String
     Friend LinksLoaded As Boolean
     Friend LinkCheckRunning As Boolean
     Friend CurrentLinkName As String
@@ -74,10 +69,12 @@ Module TracerState
     ''' DataTable fields stay Nothing until assigned.
     ''' </summary>
     Friend LinkTable As DataTable
-    Friend ResultTable As DataTable
-    Friend IsRetryNeeded As Boolean
+    Friend WorkbookTable As DataTable
     Friend ElapsedTicks As Long
 
+    ''' <summary>
+    ''' Strings declared without an initializer start as Nothing, not "", unlike CurrentOperation.
+    ''' </summary>
     Friend WorkspacePath As String
     Friend DatabasePath As String
     Friend UserName As String
@@ -88,16 +85,15 @@ Module TracerState
     Friend MissingCount As Integer
     Friend BrokenCount As Integer
     Friend CheckedCount As Integer
-    Friend RetryCount As Integer
     Friend DepthLevel As Integer
 
     Friend StartTicks As Long
     Friend StopTicks As Long
 
-    Friend SummaryTable As DataTable
-    Friend RowIndex As Integer
-    Friend IsFirstPass As Boolean
-    Friend IsLastPass As Boolean
+    Friend TreeViewLinksTable As DataTable
+    Friend LastRecordID As Integer
+    Friend IsExcel11Found As Boolean
+    Friend IsExcel12Found As Boolean
 
     Friend Const DatabaseMissingMessage As String = "Can't complete operation; Link Tracer Database Does NOT exist!"
 
@@ -105,9 +101,9 @@ Module TracerState
     ''' These collections are created once when the module loads, so they are never Nothing, and
     ''' nothing in this module clears them between runs.
     ''' </summary>
-    Friend PendingLinks As List(Of String) = New List(Of String)
+    Friend ListedWorkbooks As List(Of String) = New List(Of String)
     Friend VisitedLinks As List(Of String) = New List(Of String)
-    Friend LinkLog As ArrayList = New ArrayList
+    Friend SelectedWorkbooks As ArrayList = New ArrayList
     Friend CurrentOperation As String = ""
 
     ''' <summary>

@@ -42,7 +42,7 @@ Public Class frmMain
         Dim statusline As String
 
         'Get all workbooks in this to the current tree node
-        drv = TracerState.SummaryTable.Select(sFilter, sSort)
+        drv = TracerState.TreeViewLinksTable.Select(sFilter, sSort)
 
         For Each dr In drv
             ' Status is prefixed with a space, so the colour tests below trim it first.
@@ -96,10 +96,10 @@ Public Class frmMain
         Dim Caption As Object = Nothing
         Dim LinkDepth As Integer = 0
         Dim pctComplete As Integer = 0
-        Dim TotalCount As Long = TracerState.ResultTable.Rows.Count
+        Dim TotalCount As Long = TracerState.WorkbookTable.Rows.Count
         Dim Canceled As Boolean = False
 
-        For Each dr In TracerState.ResultTable.Rows
+        For Each dr In TracerState.WorkbookTable.Rows
             ' The visited set is cleared for each listed workbook. A workbook already reached from
             ' an earlier one is traced again under this one.
             TracerState.VisitedLinks.Clear()
@@ -109,10 +109,10 @@ Public Class frmMain
             ' tracing carries none.
             Caption = 0
 
-            ' RetryCount is not reset here, so the percentage counts every workbook traced so far
+            ' CheckedCount is not reset here, so the percentage counts every workbook traced so far
             ' against this run's total. "/" divides as Double and the Integer assignment rounds,
             ' so 1 of 3 gives 33.
-            pctComplete = (TracerState.RetryCount / TotalCount) * 100
+            pctComplete = (TracerState.CheckedCount / TotalCount) * 100
 
             ' The carried-over count can exceed TotalCount, so this keeps the reported percentage
             ' within 0 to 100.
@@ -125,9 +125,9 @@ Public Class frmMain
 
             LinkTracerUtil.TraceWorkbookLinks(CurrentDocument, LinkDepth, ExcelApp)
 
-            TracerState.RetryCount += 1
+            TracerState.CheckedCount += 1
 
-            pctComplete = (TracerState.RetryCount / TotalCount) * 100
+            pctComplete = (TracerState.CheckedCount / TotalCount) * 100
 
             If pctComplete > 100 Then : pctComplete = 100
             End If
@@ -174,7 +174,7 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As EventArgs)
-        ResultsGrid.DataSource = TracerState.ResultTable
+        ResultsGrid.DataSource = TracerState.WorkbookTable
         SetColumnLayout("VARIABLE")
         ShowWorkbookCount()
         LicenseInfoBox.Text = TracerState.LicenseChecker.GetUsername & Environment.NewLine _
@@ -197,8 +197,8 @@ Public Class frmMain
     End Sub
 
     Private Sub AddFilesButton_Click(ByVal sender As Object, ByVal e As EventArgs)
-        ' The same workbook types that AddWorkbooksFromPath takes on this pass.
-        If TracerState.IsLastPass Then
+        ' The same workbook types that AddWorkbooksFromPath takes with this Excel.
+        If TracerState.IsExcel12Found Then
             FileDialog.Filter = "Excel Workbooks|*.xls;*.xlt;*.xlsx;*.xlsm;*.xltx;*.xltm"
         Else
             FileDialog.Filter = "Excel Workbooks|*.xls;*.xlt"
@@ -217,18 +217,18 @@ Public Class frmMain
     End Sub
 
     Private Sub ShowWorkbookCount()
-        WorkbookCountBox.Text = TracerState.ResultTable.Rows.Count.ToString()
+        WorkbookCountBox.Text = TracerState.WorkbookTable.Rows.Count.ToString()
     End Sub
 
     ''' <summary>
-    ''' Removes the selected rows, or all rows, from ResultTable and PendingLinks, so that they can
+    ''' Removes the selected rows, or all rows, from WorkbookTable and ListedWorkbooks, so that they can
     ''' be added again.
     ''' </summary>
     Friend Sub RemoveWorkbooks(ByVal RemoveAll As Boolean)
         Dim rows As New List(Of DataRow)
 
         If RemoveAll Then
-            rows.AddRange(TracerState.ResultTable.Select())
+            rows.AddRange(TracerState.WorkbookTable.Select())
         Else
             For Each gridRow As DataGridViewRow In ResultsGrid.SelectedRows
                 rows.Add(CType(gridRow.DataBoundItem, DataRowView).Row)
@@ -236,8 +236,8 @@ Public Class frmMain
         End If
 
         For Each dr As DataRow In rows
-            TracerState.PendingLinks.Remove(CStr(dr("Workbook")))
-            TracerState.ResultTable.Rows.Remove(dr)
+            TracerState.ListedWorkbooks.Remove(CStr(dr("Workbook")))
+            TracerState.WorkbookTable.Rows.Remove(dr)
         Next
         ShowWorkbookCount()
     End Sub
@@ -266,7 +266,7 @@ Public Class frmMain
     Private Sub StartButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim knownIds As New List(Of Integer)
 
-        For Each running As Process In Process.GetProcessesByName(TracerState.ExcelProvider)
+        For Each running As Process In Process.GetProcessesByName(TracerState.ExcelProcessName)
             knownIds.Add(running.Id)
         Next
 
@@ -274,10 +274,10 @@ Public Class frmMain
         ExcelApp = CreateObject("Excel.Application")
 
         AutomationHelper = New clsLibraryEFT.AutomationControl
-        AutomationHelper.ControlDBPathAndFile = TracerState.LinkTarget
+        AutomationHelper.ControlDBPathAndFile = TracerState.WorkspacePath
         AutomationHelper.ControlDBTable = TracerState.ProcessIdTableName
-        AutomationHelper.ProcessName = TracerState.ExcelProvider
-        For Each running As Process In Process.GetProcessesByName(TracerState.ExcelProvider)
+        AutomationHelper.ProcessName = TracerState.ExcelProcessName
+        For Each running As Process In Process.GetProcessesByName(TracerState.ExcelProcessName)
             If Not knownIds.Contains(running.Id) Then AutomationHelper.SaveProcessID(running.Id)
         Next
 
@@ -307,7 +307,7 @@ Public Class frmMain
     Private Sub Worker2_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
         ProgressIndicator.Value = e.ProgressPercentage
         CurrentWorkbookBox.Text = CurrentPath
-        WorkbooksProcessedBox.Text = TracerState.RetryCount.ToString()
+        WorkbooksProcessedBox.Text = TracerState.CheckedCount.ToString()
     End Sub
 
     ''' <summary>
@@ -335,7 +335,7 @@ Public Class frmMain
             LinkTracerUtil.ClearControlTables()
             LinkTracerUtil.InsertTreeViewLinks()
             LinkTracerUtil.SaveLinkSummary()
-            TracerState.IsRetryNeeded = True
+            TracerState.IsResultSaved = True
         Catch ex As Exception
             ShowRunError(ex.Message)
         End Try
@@ -356,7 +356,7 @@ Public Class frmMain
         Dim root As New TreeNode("Workbooks")
 
         ReportTree.Nodes.Clear()
-        If TracerState.SummaryTable Is Nothing Then Exit Sub
+        If TracerState.TreeViewLinksTable Is Nothing Then Exit Sub
         CollapseTree(0, root, True, Not ShowNoLinks)
         ReportTree.Nodes.Add(root)
         root.Expand()

@@ -29,19 +29,19 @@ Public Class LinkTracerUtilTests
 
         Assert.Equal("<OK>", StatusOf(top))
         Assert.Equal("<OK>", StatusOf(Path.Combine(folder, "back.xlsx")))
-        Assert.Equal("top.xlsx <CIRCULAR LINK>", String.Join(" ", TracerState.SummaryTable.Select("ParentID = 2")(0).ItemArray.Skip(3)))
+        Assert.Equal("top.xlsx <CIRCULAR LINK>", String.Join(" ", TracerState.TreeViewLinksTable.Select("ParentID = 2")(0).ItemArray.Skip(3)))
         Assert.Equal("<NO ACCESS PWD>", StatusOf(Path.Combine(folder, "locked.xlsx")))
         Assert.Equal("<MISSING FROM PATH>", StatusOf(gone))
         Assert.Equal("<OK><NO LINKS><NOT IN LIST>", StatusOf(Path.Combine(other, "outside.xlsx")))
-        Assert.Equal("<NO ACCESS><NOT IN LIST>", TracerState.SummaryTable.Select("ParentID = 1 AND DisplayName LIKE '*broken.xlsx'")(0)("Status"))
+        Assert.Equal("<NO ACCESS><NOT IN LIST>", TracerState.TreeViewLinksTable.Select("ParentID = 1 AND DisplayName LIKE '*broken.xlsx'")(0)("Status"))
         Assert.Equal("<NO ACCESS PWD>", StatusOf(lockedTop))
-        Assert.Equal("<NO ACCESS>", TracerState.SummaryTable.Select("ParentID = 0 AND DisplayName LIKE '*broken.xlsx'")(0)("Status"))
+        Assert.Equal("<NO ACCESS>", TracerState.TreeViewLinksTable.Select("ParentID = 0 AND DisplayName LIKE '*broken.xlsx'")(0)("Status"))
     End Sub
 
     <Fact>
     Public Sub AddWorkbooksFromPath_TakesOnlyOlderTypesWithoutExcel12AndSubFoldersOnlyWhenAsked()
         SetUpBehindLicence()
-        TracerState.IsLastPass = False
+        TracerState.IsExcel12Found = False
         Dim folder As String = NewFolder()
         Dim book As String = MakeWorkbook(folder, "book.xls")
         Dim template As String = MakeWorkbook(folder, "template.xlt")
@@ -51,7 +51,7 @@ Public Class LinkTracerUtilTests
 
         LinkTracerUtil.AddWorkbooksFromPath(folder, True, False)
 
-        Assert.Equal({book, template}, TracerState.PendingLinks.OrderBy(Function(name) name, StringComparer.Ordinal))
+        Assert.Equal({book, template}, TracerState.ListedWorkbooks.OrderBy(Function(name) name, StringComparer.Ordinal))
     End Sub
 
 End Class

@@ -12,7 +12,7 @@ Public Class MainWindowTests
                 Dim first As String = MakeWorkbook(folder, "first.xlsx", "second.xlsx", "outside.xlsx")
                 Dim second As String = MakeWorkbook(folder, "second.xlsx")
                 MakeWorkbook(folder, "outside.xlsx")
-                Dim processedBefore As Integer = TracerState.RetryCount
+                Dim processedBefore As Integer = TracerState.CheckedCount
                 Dim form As frmMain = OpenMainWindow(first, second)
 
                 form.MainTabs.SelectedTab = form.ReportsTab
@@ -25,8 +25,8 @@ Public Class MainWindowTests
                 Assert.Equal("<OK><NO LINKS>", StatusOf(Path.Combine(folder, "second.xlsx")))
                 Assert.Equal("<OK><NO LINKS><NOT IN LIST>", StatusOf(Path.Combine(folder, "outside.xlsx")))
                 Assert.Equal(100, form.ProgressIndicator.Value)
-                Assert.Equal(processedBefore + 2, TracerState.RetryCount)
-                Assert.Equal(TracerState.RetryCount.ToString(), form.WorkbooksProcessedBox.Text)
+                Assert.Equal(processedBefore + 2, TracerState.CheckedCount)
+                Assert.Equal(TracerState.CheckedCount.ToString(), form.WorkbooksProcessedBox.Text)
                 Assert.Equal(second, form.CurrentWorkbookBox.Text)
                 Assert.Null(form.ExcelApp)
                 Assert.Equal(MsoAutomationSecurity.msoAutomationSecurityLow, excel.AutomationSecurity)
@@ -52,7 +52,7 @@ Public Class MainWindowTests
                 form.CancelButton.PerformClick()
                 WaitFor(Function() Not form.IsProcessing)
 
-                Dim traced As Integer = TracerState.SummaryTable.Select("ParentID = 0").Length
+                Dim traced As Integer = TracerState.TreeViewLinksTable.Select("ParentID = 0").Length
                 Assert.InRange(traced, 1, 29)
                 Assert.True(form.ProgressIndicator.Value < 100, "a cancelled run never reports 100")
             End Sub)
@@ -86,8 +86,8 @@ Public Class MainWindowTests
                 Dim form As frmMain = OpenMainWindow(workbook)
                 LinkTracerUtil.AddWorkbooksFromPath(workbook, True)
 
-                Assert.Equal(1, TracerState.ResultTable.Rows.Count)
-                Assert.Equal(workbook, TracerState.ResultTable.Rows(0)("Workbook"))
+                Assert.Equal(1, TracerState.WorkbookTable.Rows.Count)
+                Assert.Equal(workbook, TracerState.WorkbookTable.Rows(0)("Workbook"))
                 Assert.Equal(1, form.ResultsGrid.Rows.Count)
                 Assert.Equal(workbook, form.ResultsGrid.Rows(0).Cells(0).Value)
             End Sub)
@@ -96,7 +96,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub J4_AddingAFolderTakesItsWorkbooksAndThoseOfItsSubFolders()
         SetUpBehindLicence()
-        Assert.True(TracerState.IsLastPass, "Excel 12 is recorded in the registry that the README names")
+        Assert.True(TracerState.IsExcel12Found, "Excel 12 is recorded in the registry that the README names")
         Dim folder As String = NewFolder()
         Dim older As String = MakeWorkbook(folder, "older.xls")
         Dim newer As String = MakeWorkbook(folder, "newer.xlsm")
@@ -106,7 +106,7 @@ Public Class MainWindowTests
 
         LinkTracerUtil.AddWorkbooksFromPath(folder, True)
 
-        Assert.Equal({newer, older, nested}, TracerState.PendingLinks.OrderBy(Function(name) name, StringComparer.Ordinal))
+        Assert.Equal({newer, older, nested}, TracerState.ListedWorkbooks.OrderBy(Function(name) name, StringComparer.Ordinal))
     End Sub
 
     <Fact>
@@ -122,16 +122,16 @@ Public Class MainWindowTests
                 form.ResultsGrid.ClearSelection()
                 form.ResultsGrid.Rows(0).Selected = True
                 form.RemoveSelectedButton.PerformClick()
-                Assert.Equal({second}, TracerState.PendingLinks)
-                Assert.Equal(1, TracerState.ResultTable.Rows.Count)
+                Assert.Equal({second}, TracerState.ListedWorkbooks)
+                Assert.Equal(1, TracerState.WorkbookTable.Rows.Count)
                 Assert.Equal("1", form.WorkbookCountBox.Text)
 
                 form.RemoveAllButton.PerformClick()
-                Assert.Empty(TracerState.PendingLinks)
+                Assert.Empty(TracerState.ListedWorkbooks)
                 Assert.Equal("0", form.WorkbookCountBox.Text)
 
                 LinkTracerUtil.AddWorkbooksFromPath(first, True)
-                Assert.Equal(1, TracerState.ResultTable.Rows.Count)
+                Assert.Equal(1, TracerState.WorkbookTable.Rows.Count)
             End Sub)
     End Sub
 

@@ -7,7 +7,7 @@ Public Class ResultsTests
         OnUiThread(
             Sub()
                 SetUpBehindLicence()
-                Query(TracerState.LinkPath, "INSERT INTO tblSummaryStatus (WorkbookName) VALUES(?)", "an earlier run")
+                Query(TracerState.DatabasePath, "INSERT INTO tblSummaryStatus (WorkbookName) VALUES(?)", "an earlier run")
                 Dim folder As String = NewFolder()
                 Dim parent As String = MakeWorkbook(folder, "parent.xlsx", "child.xlsx", "gone.xlsx", "leaf.xlsx", "locked.xlsx")
                 Dim child As String = MakeWorkbook(folder, "child.xlsx")
@@ -17,11 +17,11 @@ Public Class ResultsTests
 
                 RunTrace(form)
 
-                Assert.True(TracerState.IsRetryNeeded)
-                Dim links As DataTable = Query(TracerState.LinkPath, "SELECT RecordID, ParentID, DisplayName, Status FROM tblTreeViewLinks ORDER BY RecordID")
-                Assert.Equal(TracerState.SummaryTable.Rows.Count, links.Rows.Count)
+                Assert.True(TracerState.IsResultSaved)
+                Dim links As DataTable = Query(TracerState.DatabasePath, "SELECT RecordID, ParentID, DisplayName, Status FROM tblTreeViewLinks ORDER BY RecordID")
+                Assert.Equal(TracerState.TreeViewLinksTable.Rows.Count, links.Rows.Count)
                 Assert.Equal({child, "<OK><NO LINKS>"}, {links.Rows(1)("DisplayName"), links.Rows(1)("Status")})
-                Dim summary As DataTable = Query(TracerState.LinkPath, "SELECT * FROM tblSummaryStatus")
+                Dim summary As DataTable = Query(TracerState.DatabasePath, "SELECT * FROM tblSummaryStatus")
                 Assert.Equal(5, summary.Rows.Count)
                 ' InList, LinksToOthers, OthersLinkToIt, NoAccess, Missing
                 Assert.Equal({True, True, False, False, False}, Flags(summary, parent))
@@ -40,9 +40,9 @@ Public Class ResultsTests
     <Fact>
     Public Sub ClearControlTables_FailsWithoutTheDatabase()
         SetUpBehindLicence()
-        TracerState.LinkPath = Path.Combine(NewFolder(), "LinkTracer.mde")
+        TracerState.DatabasePath = Path.Combine(NewFolder(), "LinkTracer.mde")
         Dim failure As Exception = Assert.Throws(Of Exception)(Sub() LinkTracerUtil.ClearControlTables())
-        Assert.Equal("Missing control database: '" & TracerState.LinkPath & "'!", failure.Message)
+        Assert.Equal("Missing control database: '" & TracerState.DatabasePath & "'!", failure.Message)
     End Sub
 
     <Fact>
@@ -66,13 +66,13 @@ Public Class ResultsTests
                 Dim hungExcel As String = Path.Combine(NewFolder(), "excel")
                 File.Copy("/bin/sleep", hungExcel)
                 Dim hung As Process = Process.Start(hungExcel, "120")
-                Query(TracerState.LinkTarget, "INSERT INTO tblProcessIDs (ProcessID) VALUES(?)", hung.Id)
+                Query(TracerState.WorkspacePath, "INSERT INTO tblProcessIDs (ProcessID) VALUES(?)", hung.Id)
                 Dim form As frmMain = OpenMainWindow(MakeWorkbook(NewFolder(), "any.xlsx"))
 
                 RunTrace(form)
 
                 Assert.True(hung.WaitForExit(10000), "the saved Excel process is ended")
-                Assert.Equal(0, Query(TracerState.LinkTarget, "SELECT * FROM tblProcessIDs").Rows.Count)
+                Assert.Equal(0, Query(TracerState.WorkspacePath, "SELECT * FROM tblProcessIDs").Rows.Count)
             End Sub)
     End Sub
 

@@ -16,13 +16,13 @@ Friend Module TestSupport
         TracerState.LicenseChecker = New DeployLXLicenseCheck With {
             .License = New SecureLicense With {.IsTrial = trial, .IsUnlocked = True},
             .Username = "Test Holder", .SerialNumber = "SN-0042"}
-        TracerState.IsFirstPass = LinkTracerUtil.IsExcel11Installed()
-        TracerState.IsLastPass = LinkTracerUtil.IsExcel12Installed()
-        TracerState.LinkPath = Path.Combine(Startup.AppDirectory, "LinkTracer.mde")
-        TracerState.LinkTarget = Path.Combine(Startup.AppDirectory, "Workspace.mde")
-        TracerState.IsRetryNeeded = False
-        TracerState.PendingLinks.Clear()
-        TracerState.LinkLog.Clear()
+        TracerState.IsExcel11Found = LinkTracerUtil.IsExcel11Installed()
+        TracerState.IsExcel12Found = LinkTracerUtil.IsExcel12Installed()
+        TracerState.DatabasePath = Path.Combine(Startup.AppDirectory, "LinkTracer.mde")
+        TracerState.WorkspacePath = Path.Combine(Startup.AppDirectory, "Workspace.mde")
+        TracerState.IsResultSaved = False
+        TracerState.ListedWorkbooks.Clear()
+        TracerState.SelectedWorkbooks.Clear()
         LinkTracerUtil.CreateWorkbookTable()
     End Sub
 
@@ -139,7 +139,7 @@ Friend Module TestSupport
     End Sub
 
     Function StatusOf(ByVal displayName As String) As String
-        Return CStr(TracerState.SummaryTable.Select("DisplayName = '" & LinkTracerUtil.EscapeQuotes(displayName) & "'")(0)("Status"))
+        Return CStr(TracerState.TreeViewLinksTable.Select("DisplayName = '" & LinkTracerUtil.EscapeQuotes(displayName) & "'")(0)("Status"))
     End Function
 
     Function Query(ByVal database As String, ByVal sql As String, ParamArray values As Object()) As DataTable
