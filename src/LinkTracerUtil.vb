@@ -16,11 +16,7 @@ Module LinkTracerUtil
     ''' </summary>
     Public Function EscapeQuotes(ByVal strIn As String) As String
 
-        Dim sTemp As String
-
-        sTemp = Regex.Replace(strIn, "\'", "''")
-
-        Return sTemp
+        Return Regex.Replace(strIn, "\'", "''")
 
     End Function
 #Region " Check registry for MS Excel office 11 App "
@@ -447,7 +443,6 @@ Module LinkTracerUtil
     Public Sub CreateWorkbookTable()
 
         Dim oColumn As DataColumn
-        Dim origException As Exception
 
         Try
 
@@ -470,8 +465,7 @@ Module LinkTracerUtil
 
         Catch exp As Exception
 
-            origException = exp
-            Throw origException
+            Throw exp
 
         End Try
 
@@ -538,8 +532,7 @@ Module LinkTracerUtil
 
         Catch exp As Exception
 
-            Dim origException As Exception = exp
-            Throw origException
+            Throw exp
 
         End Try
 
@@ -770,7 +763,7 @@ Module LinkTracerUtil
         Try
 
             ' A viewer already running for this user is left alone, and no second one is started.
-            If oUtilities.OwnerProcessIsRunning(New String() {"winhlp32.exe".ToLower}, System.Environment.UserName) Then
+            If oUtilities.OwnerProcessIsRunning(New String() {"winhlp32.exe"}, System.Environment.UserName) Then
                 Exit Sub
             End If
 
@@ -831,33 +824,33 @@ Module LinkTracerUtil
                                        ByVal iParentWorkbookID As Integer, _
                                        ByRef oExcelApp As Excel.Application) As Boolean
 
-        Dim bAccessPWDocked As Boolean
+        Dim bPasswordProtected As Boolean
         Dim bLinksOkay As Boolean
         Dim iRecord As Integer
         Dim rowNew As System.Data.DataRow
         Dim roFind() As DataRow
-        Dim xlCheckResult As Object
+        Dim oLinkSources As Object
         Dim oLinkList As Array
         Dim oMatchFirst As Match
         Dim rxExcelFileType As Regex
         Dim sChildFileName As String
         Dim sChildPath As String
-        Dim sAppendChildPath As String
-        Dim sLookForward As String
-        Dim sAppendParentFileName As String
+        Dim sChildFolder As String
+        Dim sFilter As String
+        Dim sWorkbookFileName As String
         Dim sWorkbookPath As String
-        Dim sAppendParentParentFolder As String
-        Dim sParentDisplayName As String
+        Dim sParentPathName As String
+        Dim sParentFolder As String
         Dim sDisplayNameClean As String
         Dim sLinkRaw As String
-        Dim oExcelWB_Binding As Excel.Workbook = Nothing
-        Dim oExcelWB_NoEvents As Excel.Workbook = Nothing
+        Dim oWorkbook As Excel.Workbook = Nothing
+        Dim oChildWorkbook As Excel.Workbook = Nothing
 
-        sAppendParentParentFolder = ""  'Full path & FileName of the parent
-        sParentDisplayName = ""
+        sParentPathName = ""  'Full path & FileName of the parent
+        sParentFolder = ""
         sWorkbookPath = ""
-        sAppendParentFileName = ""
-        sAppendChildPath = ""
+        sWorkbookFileName = ""
+        sChildFolder = ""
         sChildFileName = ""
 
         Try
@@ -872,26 +865,26 @@ Module LinkTracerUtil
 
                 ' The parent's folder is used only to shorten ReportName. The parent record must
                 ' already be in TreeViewLinksTable, since roFind(0) is read without a check.
-                sLookForward = "[RecordID] = " & iParentWorkbookID.ToString
+                sFilter = "[RecordID] = " & iParentWorkbookID.ToString
 
-                roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
-                sAppendParentParentFolder = CStr(roFind(0)("DisplayName"))
+                roFind = TracerState.TreeViewLinksTable.Select(sFilter)
+                sParentPathName = CStr(roFind(0)("DisplayName"))
 
-                oMatchFirst = rxExcelFileType.Match(sAppendParentParentFolder)
+                oMatchFirst = rxExcelFileType.Match(sParentPathName)
 
-                sParentDisplayName = oMatchFirst.Groups("Path").ToString
+                sParentFolder = oMatchFirst.Groups("Path").ToString
 
             Else
 
                 'Clean-up for base file
-                sParentDisplayName = ""
+                sParentFolder = ""
 
             End If
 
             ' Save the workbook path and name
             oMatchFirst = rxExcelFileType.Match(sWorkbookPathName)
             sWorkbookPath = oMatchFirst.Groups("Path").ToString
-            sAppendParentFileName = oMatchFirst.Groups("FileName").ToString
+            sWorkbookFileName = oMatchFirst.Groups("FileName").ToString
 
             ' The open passes UpdateLinks False, ReadOnly True and an empty Password, so links are
             ' not refreshed and a protected workbook fails instead of asking for a password. Any
@@ -906,17 +899,17 @@ Module LinkTracerUtil
                 TracerState.VisitedLinks.Add(sWorkbookPathName)
 
                 ' Open read-only; a password protected workbook raises an error
-                oExcelWB_Binding = oExcelApp.Workbooks.Open(sWorkbookPathName, False, True, , "")
+                oWorkbook = oExcelApp.Workbooks.Open(sWorkbookPathName, False, True, , "")
                 oExcelApp.Visible = False
 
-                xlCheckResult = oExcelWB_Binding.LinkSources(Excel.XlLinkType.xlExcelLinks)
+                oLinkSources = oWorkbook.LinkSources(Excel.XlLinkType.xlExcelLinks)
                 ' Closed right after its link list is read and before any child is opened, so at
                 ' most one workbook is open at a time through the recursion. Setting the variable
                 ' to Nothing keeps the Finally block from closing it a second time.
-                oExcelWB_Binding.Close(False)
-                oExcelWB_Binding = Nothing
+                oWorkbook.Close(False)
+                oWorkbook = Nothing
 
-                oLinkList = DirectCast(xlCheckResult, Array)
+                oLinkList = DirectCast(oLinkSources, Array)
 
                 ' LinkSources returns nothing when the workbook has no Excel links.
                 ' SaveLinkSummary reads <NO LINKS> as "does not link to others".
@@ -932,9 +925,9 @@ Module LinkTracerUtil
                 ' filter. The pair (ParentID, DisplayName) is kept unique. When the caller added
                 ' this workbook's row before recursing, the check finds that row, and a workbook
                 ' without links gets <NO LINKS> after the caller's <OK>.
-                sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
+                sFilter = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                     sDisplayNameClean & "'"
-                roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
+                roFind = TracerState.TreeViewLinksTable.Select(sFilter)
 
                 ' If it is not
                 '   then add
@@ -952,8 +945,8 @@ Module LinkTracerUtil
                     ' Example: parent C:\a\p.xls, workbook C:\a\c.xls gives ReportName "c.xls";
                     ' workbook C:\b\c.xls keeps the full path. A top-level workbook has an empty
                     ' parent folder, so it always keeps its full path.
-                    If sWorkbookPath = sParentDisplayName Then
-                        rowNew("ReportName") = sAppendParentFileName
+                    If sWorkbookPath = sParentFolder Then
+                        rowNew("ReportName") = sWorkbookFileName
                     Else
                         rowNew("ReportName") = sWorkbookPathName
                     End If
@@ -981,9 +974,9 @@ Module LinkTracerUtil
                 End If
 
                 sDisplayNameClean = EscapeQuotes(sWorkbookPathName)
-                sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
+                sFilter = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                     sDisplayNameClean & "'"
-                roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
+                roFind = TracerState.TreeViewLinksTable.Select(sFilter)
 
                 ' If it is not
                 '   then add
@@ -998,8 +991,8 @@ Module LinkTracerUtil
                     rowNew("DisplayName") = sWorkbookPathName
                     rowNew("Status") = sLinkRaw
 
-                    If sWorkbookPath = sParentDisplayName Then
-                        rowNew("ReportName") = sAppendParentFileName
+                    If sWorkbookPath = sParentFolder Then
+                        rowNew("ReportName") = sWorkbookFileName
                     Else
                         rowNew("ReportName") = sWorkbookPathName
                     End If
@@ -1030,17 +1023,17 @@ Module LinkTracerUtil
                     sChildPath = CStr(oLinkList(iIndex))
 
                     ' Find the parent record
-                    sLookForward = "[RecordID] = " & iParentWorkbookID.ToString
-                    roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
-                    sAppendParentParentFolder = CStr(roFind(0)("DisplayName"))
+                    sFilter = "[RecordID] = " & iParentWorkbookID.ToString
+                    roFind = TracerState.TreeViewLinksTable.Select(sFilter)
+                    sParentPathName = CStr(roFind(0)("DisplayName"))
 
-                    oMatchFirst = rxExcelFileType.Match(sAppendParentParentFolder)
+                    oMatchFirst = rxExcelFileType.Match(sParentPathName)
 
-                    sParentDisplayName = oMatchFirst.Groups("Path").ToString
+                    sParentFolder = oMatchFirst.Groups("Path").ToString
 
                     oMatchFirst = rxExcelFileType.Match(sChildPath)
 
-                    sAppendChildPath = oMatchFirst.Groups("Path").ToString
+                    sChildFolder = oMatchFirst.Groups("Path").ToString
                     sChildFileName = oMatchFirst.Groups("FileName").ToString
 
                     ' Don't loop (reset a file and start processing it all over again)
@@ -1059,7 +1052,7 @@ Module LinkTracerUtil
                         rowNew("DisplayName") = sChildPath
                         rowNew("Status") = sLinkRaw
 
-                        If sAppendChildPath = sParentDisplayName Then
+                        If sChildFolder = sParentFolder Then
                             rowNew("ReportName") = sChildFileName
                         Else
                             rowNew("ReportName") = sChildPath
@@ -1075,23 +1068,23 @@ Module LinkTracerUtil
                         ' The linked file might not exist because of a move or rename
                         If File.Exists(sChildPath) = True Then
 
-                            ' bAccessPWDocked is read only when the open failed, so a value left
+                            ' bPasswordProtected is read only when the open failed, so a value left
                             ' over from an earlier pass doesn't matter after a successful open.
                             bLinksOkay = True
 
                             Try
 
                                 ' Open read-only just to test access
-                                oExcelWB_NoEvents = oExcelApp.Workbooks.Open(sChildPath, False, True)
-                                oExcelWB_NoEvents.Close(False)
-                                oExcelWB_NoEvents = Nothing
+                                oChildWorkbook = oExcelApp.Workbooks.Open(sChildPath, False, True)
+                                oChildWorkbook.Close(False)
+                                oChildWorkbook = Nothing
 
                             Catch ex As System.Exception
 
                                 If Regex.Match(ex.Message, "the\spassword\syou\ssupplied\sis\snot\scorrect", RegexOptions.IgnoreCase).Success Then
-                                    bAccessPWDocked = True
+                                    bPasswordProtected = True
                                 Else
-                                    bAccessPWDocked = False
+                                    bPasswordProtected = False
                                 End If
                                 bLinksOkay = False
 
@@ -1099,7 +1092,7 @@ Module LinkTracerUtil
 
                             If bLinksOkay = True Then
                                 sLinkRaw = "<OK>"
-                            ElseIf bAccessPWDocked = True Then
+                            ElseIf bPasswordProtected = True Then
                                 sLinkRaw = "<NO ACCESS PWD>"
                             Else
                                 sLinkRaw = "<NO ACCESS>"
@@ -1120,9 +1113,9 @@ Module LinkTracerUtil
                             End If
 
                             sDisplayNameClean = EscapeQuotes(sChildPath)
-                            sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
+                            sFilter = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                              sDisplayNameClean & "'"
-                            roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
+                            roFind = TracerState.TreeViewLinksTable.Select(sFilter)
 
                             ' If it is not
                             '   then add
@@ -1137,7 +1130,7 @@ Module LinkTracerUtil
                                 rowNew("DisplayName") = sChildPath
                                 rowNew("Status") = sLinkRaw
 
-                                If sAppendChildPath = sParentDisplayName Then
+                                If sChildFolder = sParentFolder Then
                                     rowNew("ReportName") = sChildFileName
                                 Else
                                     rowNew("ReportName") = sChildPath
@@ -1175,9 +1168,9 @@ Module LinkTracerUtil
                             End If
 
                             sDisplayNameClean = EscapeQuotes(sChildPath)
-                            sLookForward = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
+                            sFilter = "[ParentID] = " & iParentWorkbookID.ToString & " AND [DisplayName] = '" & _
                                 sDisplayNameClean & "'"
-                            roFind = TracerState.TreeViewLinksTable.Select(sLookForward)
+                            roFind = TracerState.TreeViewLinksTable.Select(sFilter)
 
                             ' If it is not
                             '   then add
@@ -1192,7 +1185,7 @@ Module LinkTracerUtil
                                 rowNew("DisplayName") = sChildPath
                                 rowNew("Status") = sLinkRaw
 
-                                If sAppendChildPath = sParentDisplayName Then
+                                If sChildFolder = sParentFolder Then
                                     rowNew("ReportName") = sChildFileName
                                 Else
                                     rowNew("ReportName") = sChildPath
@@ -1217,21 +1210,21 @@ Module LinkTracerUtil
         Finally
 
             ' Clean up the workbooks but leave the Excel application for another workbook
-            If Not oExcelWB_Binding Is Nothing Then
+            If Not oWorkbook Is Nothing Then
 
                 'close the workbook
-                oExcelWB_Binding.Close(SaveChanges:=False)
+                oWorkbook.Close(SaveChanges:=False)
                 ' Reached only when an exception left a workbook open. It is closed without
                 ' saving, and the Excel application is left running for the caller.
-                oExcelWB_Binding = Nothing
+                oWorkbook = Nothing
 
             End If
 
-            If Not oExcelWB_NoEvents Is Nothing Then
+            If Not oChildWorkbook Is Nothing Then
 
                 'close the workbook
-                oExcelWB_NoEvents.Close(SaveChanges:=False)
-                oExcelWB_NoEvents = Nothing
+                oChildWorkbook.Close(SaveChanges:=False)
+                oChildWorkbook = Nothing
 
             End If
 
@@ -1251,8 +1244,8 @@ Module LinkTracerUtil
 
         Dim bWorkbookFound As Boolean
         Dim bLinksToOthers As Boolean
-        Dim bAccessNoDocked As Boolean
-        Dim bMissingNoDocked As Boolean
+        Dim bMissing As Boolean
+        Dim bNoAccess As Boolean
         Dim bOthersLinkToMe As Boolean
         Dim iInsertResult As Integer
         Dim iParentID As Integer
@@ -1327,8 +1320,8 @@ Module LinkTracerUtil
                 ' workbook's links were absent or could not be read.
                 bLinksToOthers = True
                 bOthersLinkToMe = False
-                bMissingNoDocked = False
-                bAccessNoDocked = False
+                bNoAccess = False
+                bMissing = False
 
                 ' Quotes are doubled for the Select filter. InList is True only when the path is
                 ' one of the workbooks the user selected (WorkbookTable).
@@ -1372,14 +1365,12 @@ Module LinkTracerUtil
 
                     ' No access, flag
                     If sStatus.Contains("<NO ACCESS>") OrElse sStatus.Contains("<NO ACCESS PWD>") Then
-                        ' bMissingNoDocked feeds the NoAccess column and bAccessNoDocked feeds the
-                        ' Missing column.
-                        bMissingNoDocked = True
+                        bNoAccess = True
                     End If
 
                     ' Moved somewhere else or just missing
                     If sStatus.Contains("<MISSING FROM PATH>") Then
-                        bAccessNoDocked = True
+                        bMissing = True
                     End If
 
                 End While
@@ -1395,8 +1386,8 @@ Module LinkTracerUtil
                 comSD.Parameters.AddWithValue("InList", bWorkbookFound)
                 comSD.Parameters.AddWithValue("LinksToOthers", bLinksToOthers)
                 comSD.Parameters.AddWithValue("OthersLinkToIt", bOthersLinkToMe)
-                comSD.Parameters.AddWithValue("NoAccess", bMissingNoDocked)
-                comSD.Parameters.AddWithValue("Missing", bAccessNoDocked)
+                comSD.Parameters.AddWithValue("NoAccess", bNoAccess)
+                comSD.Parameters.AddWithValue("Missing", bMissing)
                 comSD.Parameters.AddWithValue("Notes", " ")
 
                 iInsertResult = comSD.ExecuteNonQuery()

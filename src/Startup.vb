@@ -34,8 +34,8 @@ Module Startup
         Dim strWebResp As String
         Dim strCompName As String = ""
         Dim strNow As String
-        Dim strThisEXENMED As String
-        Dim strThisEXEPath As String
+        Dim strThisEXEPathAndName As String
+        Dim strThisEXEDrive As String
 
 
         strCompName = ""
@@ -59,10 +59,10 @@ Module Startup
         li = Nothing
 
         ' set path to valid file
-        strThisEXENMED = Reflection.Assembly.GetExecutingAssembly.Location
+        strThisEXEPathAndName = Reflection.Assembly.GetExecutingAssembly.Location
         ' Components are located beside the executable, not in the working directory; e.g.
         ' C:\Tools\WLT\WorkbookLinkTracer.exe gives AppDirectory C:\Tools\WLT.
-        fi = My.Computer.FileSystem.GetFileInfo(strThisEXENMED)
+        fi = My.Computer.FileSystem.GetFileInfo(strThisEXEPathAndName)
 
         ' determine exe path
         AppDirectory = fi.DirectoryName
@@ -143,11 +143,11 @@ Module Startup
 
             ' Only used in the message; C:\Tools\WLT gives C:\, a UNC path gives its
             ' \\server\share root.
-            strThisEXEPath = System.IO.Path.GetPathRoot(AppDirectory)
+            strThisEXEDrive = System.IO.Path.GetPathRoot(AppDirectory)
 
             ' make sure program is running from the hard drive
             If util.DriveIsLocal(AppDirectory) <> True Then
-                strMsg = "Drive '" & strThisEXEPath & "' is not a local drive; this software must be run from a local hard drive; please email support@tracer-help.example for assistance!" _
+                strMsg = "Drive '" & strThisEXEDrive & "' is not a local drive; this software must be run from a local hard drive; please email support@tracer-help.example for assistance!" _
                             & System.Environment.NewLine & System.Environment.NewLine _
                             & "A copy of this message can be found in the log file:" _
                             & System.Environment.NewLine & applog.LogPathAndFileName
