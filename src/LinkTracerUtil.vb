@@ -665,7 +665,7 @@ Module LinkTracerUtil
 
         If TracerState.IsResultSaved = True Then
 
-            sLocationFile = "EFTAccessRuntimeLocation.txt"
+            sLocationFile = TracerState.RuntimeLocationFileName
             sLocationPath = Startup.AppDirectory & "\" & sLocationFile
 
             If sLocationFile.Length = 0 OrElse Not File.Exists(sLocationPath) Then
@@ -734,7 +734,7 @@ Module LinkTracerUtil
 
         Else
 
-            sMessage = "Can't complete operation; Link Tracer Database Does NOT exist!"
+            sMessage = TracerState.DatabaseMissingMessage
             oUtilities.SystemMessage(sMessage, MsgTitle.Info, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, False, "")
 
         End If

@@ -260,18 +260,18 @@ Module Startup
 
             ' Both database files must sit beside the executable; a missing one stops startup
             ' before any Excel process is touched.
-            TracerState.DatabasePath = System.IO.Path.Combine(AppDirectory, "LinkTracer.mde")
+            TracerState.DatabasePath = System.IO.Path.Combine(AppDirectory, TracerState.LinkTracerDatabaseFile)
             If System.IO.File.Exists(TracerState.DatabasePath) Then
             Else
-                strMsg = "Required Component Missing; please re-install software!" & System.Environment.NewLine & "Component: LinkTracer.mde"
+                strMsg = "Required Component Missing; please re-install software!" & System.Environment.NewLine & "Component: " & TracerState.LinkTracerDatabaseFile
                 util.SystemMessage(strMsg, clsLibraryEFT.Utilities.MsgTitle.Critical, MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, False, "Can't Start Software")
                 Exit Sub
             End If
 
-            TracerState.WorkspacePath = System.IO.Path.Combine(AppDirectory, "Workspace.mde")
+            TracerState.WorkspacePath = System.IO.Path.Combine(AppDirectory, TracerState.WorkspaceDatabaseFile)
             If System.IO.File.Exists(TracerState.WorkspacePath) Then
             Else
-                strMsg = "Required Component Missing; please re-install software!" & System.Environment.NewLine & "Component: Workspace.mde"
+                strMsg = "Required Component Missing; please re-install software!" & System.Environment.NewLine & "Component: " & TracerState.WorkspaceDatabaseFile
                 util.SystemMessage(strMsg, clsLibraryEFT.Utilities.MsgTitle.Critical, MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, False, "Can't Start Software")
                 Exit Sub
             End If
@@ -283,8 +283,8 @@ Module Startup
             ' The process IDs to end are read from tblProcessIDs in Workspace.mde, which is why
             ' that file is checked first.
             au.ControlDBPathAndFile = TracerState.WorkspacePath
-            au.ControlDBTable = "tblProcessIDs"
-            au.ProcessName = "excel"
+            au.ControlDBTable = TracerState.ProcessIdTableName
+            au.ProcessName = TracerState.ExcelProcessName
             ' Runs before the main window opens, so only Excel processes listed from earlier runs
             ' are ended, not ones this run starts.
             au.KillSavedProcessIDs()

@@ -52,7 +52,7 @@ Partial Class frmMain
     Friend WithEvents RemoveAllButton As System.Windows.Forms.Button
     Friend WithEvents CurrentWorkbookBox As System.Windows.Forms.TextBox
     Friend WithEvents ToggleNoLinksMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents Worker2 As System.ComponentModel.BackgroundWorker
+    Friend WithEvents TraceWorker As System.ComponentModel.BackgroundWorker
     Friend WithEvents DefaultColumnsButton As System.Windows.Forms.Button
     Friend WithEvents AutofitColumnsButton As System.Windows.Forms.Button
     Friend WithEvents ExpandTreeMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -97,7 +97,7 @@ Partial Class frmMain
         Me.RemoveAllButton = New System.Windows.Forms.Button()
         Me.CurrentWorkbookBox = New System.Windows.Forms.TextBox()
         Me.ToggleNoLinksMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.Worker2 = New System.ComponentModel.BackgroundWorker()
+        Me.TraceWorker = New System.ComponentModel.BackgroundWorker()
         Me.DefaultColumnsButton = New System.Windows.Forms.Button()
         Me.AutofitColumnsButton = New System.Windows.Forms.Button()
         Me.ExpandTreeMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -381,10 +381,10 @@ Partial Class frmMain
         Me.ReportTree.Dock = System.Windows.Forms.DockStyle.Fill
         Me.ReportTree.Name = "ReportTree"
         '
-        'Worker2
+        'TraceWorker
         '
-        Me.Worker2.WorkerReportsProgress = True
-        Me.Worker2.WorkerSupportsCancellation = True
+        Me.TraceWorker.WorkerReportsProgress = True
+        Me.TraceWorker.WorkerSupportsCancellation = True
         '
         'frmMain
         '

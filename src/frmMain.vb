@@ -21,21 +21,15 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Adds as children of Node the rows whose ParentID equals CollapseDepth, then recurses with
+    ''' Adds as children of Node the rows whose ParentID equals ParentRecordID, then recurses with
     ''' each row's RecordID. NoLinksOnly applies only to this first level because the recursive call
     ''' passes False.
     ''' </summary>
-    Private Sub CollapseTree(ByVal CollapseDepth As Integer, ByRef Node As TreeNode, Optional ByVal DisplayStatus As Boolean = True, Optional ByVal NoLinksOnly As Boolean = False)
-        Dim rgx As New System.Text.RegularExpressions.Regex("^(?<Path>.*)[\\/](?<FileName>.*\.(?:xlsx|xlsm|xltx|xltm|xls|xlt))$",
-                System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-
-        Dim sFilter As String = "ParentID = " & CollapseDepth.ToString()
+    Private Sub AddTreeNodes(ByVal ParentRecordID As Integer, ByRef Node As TreeNode, Optional ByVal DisplayStatus As Boolean = True, Optional ByVal NoLinksOnly As Boolean = False)
+        Dim sFilter As String = "ParentID = " & ParentRecordID.ToString()
         Dim sSort As String = "ReportName ASC"
         Dim dr As DataRow
         Dim drv As DataRow()
-        Dim ReportPath As String
-        Dim ReportFileName As String
-        Dim mat As Text.RegularExpressions.Match
 
         Dim NewNode As TreeNode
         Dim newline As String
@@ -47,9 +41,6 @@ Public Class frmMain
         For Each dr In drv
             ' Status is prefixed with a space, so the colour tests below trim it first.
             statusline = " " & dr("Status")
-            ReportFileName = dr("DisplayName")
-            mat = rgx.Match(ReportFileName)
-            ReportPath = mat.Groups("Path").ToString()
 
             newline = dr("ReportName") & statusline
 
@@ -84,17 +75,16 @@ Public Class frmMain
             End If
 
             Node.Nodes.Add(NewNode)
-            CollapseTree(CInt(dr("RecordID")), NewNode, DisplayStatus, False)
+            AddTreeNodes(CInt(dr("RecordID")), NewNode, DisplayStatus, False)
         Next
 
     End Sub
 
-    Private Sub Worker2_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Worker2.DoWork
+    Private Sub TraceWorker_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles TraceWorker.DoWork
         Dim BGW As System.ComponentModel.BackgroundWorker = CType(sender, System.ComponentModel.BackgroundWorker)
 
         Dim dr As DataRow
         Dim Caption As Object = Nothing
-        Dim LinkDepth As Integer = 0
         Dim pctComplete As Integer = 0
         Dim TotalCount As Long = TracerState.WorkbookTable.Rows.Count
         Dim Canceled As Boolean = False
@@ -121,9 +111,7 @@ Public Class frmMain
 
             BGW.ReportProgress(pctComplete, Caption)
 
-            LinkDepth = 0
-
-            LinkTracerUtil.TraceWorkbookLinks(CurrentDocument, LinkDepth, ExcelApp)
+            LinkTracerUtil.TraceWorkbookLinks(CurrentDocument, 0, ExcelApp)
 
             TracerState.CheckedCount += 1
 
@@ -191,7 +179,7 @@ Public Class frmMain
     ''' </summary>
     Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
         If IsProcessing Then
-            Worker2.CancelAsync()
+            TraceWorker.CancelAsync()
             ExcelApp.Quit()
         End If
     End Sub
@@ -288,11 +276,11 @@ Public Class frmMain
         IsProcessing = True
         StartTime = DateTime.Now
         EnableRunControls(False)
-        Worker2.RunWorkerAsync()
+        TraceWorker.RunWorkerAsync()
     End Sub
 
     Private Sub CancelButton_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Worker2.CancelAsync()
+        TraceWorker.CancelAsync()
     End Sub
 
     Private Sub EnableRunControls(ByVal Enabled As Boolean)
@@ -304,7 +292,7 @@ Public Class frmMain
         CancelButton.Enabled = Not Enabled
     End Sub
 
-    Private Sub Worker2_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
+    Private Sub TraceWorker_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
         ProgressIndicator.Value = e.ProgressPercentage
         CurrentWorkbookBox.Text = CurrentPath
         WorkbooksProcessedBox.Text = TracerState.CheckedCount.ToString()
@@ -314,7 +302,7 @@ Public Class frmMain
     ''' Ends a run: Excel is restored, quit and released, hung Excel processes are ended, the
     ''' results are saved to the Link Tracer database and shown as a tree.
     ''' </summary>
-    Private Sub Worker2_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub TraceWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
         ExcelApp.AutomationSecurity = MacroSecurity
         ExcelApp.Quit()
         LinkTracerUtil.ReleaseComObject(ExcelApp)
@@ -357,7 +345,7 @@ Public Class frmMain
 
         ReportTree.Nodes.Clear()
         If TracerState.TreeViewLinksTable Is Nothing Then Exit Sub
-        CollapseTree(0, root, True, Not ShowNoLinks)
+        AddTreeNodes(0, root, True, Not ShowNoLinks)
         ReportTree.Nodes.Add(root)
         root.Expand()
     End Sub
@@ -388,8 +376,8 @@ Public Class frmMain
         AddHandler StartButton.Click, AddressOf StartButton_Click
         AddHandler CollapseTreeMenuItem.Click, AddressOf CollapseTreeMenuItem_Click
         AddHandler ToggleNoLinksMenuItem.Click, AddressOf ToggleNoLinksMenuItem_Click
-        AddHandler Worker2.RunWorkerCompleted, AddressOf Worker2_RunWorkerCompleted
-        AddHandler Worker2.ProgressChanged, AddressOf Worker2_ProgressChanged
+        AddHandler TraceWorker.RunWorkerCompleted, AddressOf TraceWorker_RunWorkerCompleted
+        AddHandler TraceWorker.ProgressChanged, AddressOf TraceWorker_ProgressChanged
         AddHandler AutofitColumnsButton.Click, AddressOf AutofitColumnsButton_Click
         AddHandler ExpandTreeMenuItem.Click, AddressOf ExpandTreeMenuItem_Click
     End Sub

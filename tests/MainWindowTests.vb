@@ -216,9 +216,9 @@ Public Class MainWindowTests
                 form.MainTabs.SelectedTab = form.ReportsTab
                 form.StartButton.PerformClick()
                 form.Close()
-                Assert.True(form.Worker2.CancellationPending)
+                Assert.True(form.TraceWorker.CancellationPending)
                 Assert.True(form.IsDisposed)
-                WaitFor(Function() Not form.Worker2.IsBusy)
+                WaitFor(Function() Not form.TraceWorker.IsBusy)
             End Sub)
     End Sub
 
